@@ -1,0 +1,244 @@
+Imports Microsoft.VisualBasic
+
+Namespace CrossingChartsLibrary
+
+	Public Enum ZOOM_MODE
+		BOTH_AXIS=0
+		XAXIS_ONLY=1
+		YAXIS_ONLY=2
+		ZAXIS_ONLY=3
+	End Enum
+
+	''' <summary>
+	''' Stored codes: 2D styles run 1 to 30, 3D from 101, XYZ from 120. No member is 0, so a
+	''' zero-initialized value matches none.
+	''' </summary>
+	Public Enum STYLE2D3D
+        STYLE2D_BAR = 1
+		STYLE2D_ACUM
+		STYLE2D_LINE
+		STYLE2D_POINT
+		STYLE2D_PIE
+		STYLE2D_STACKED_AREA
+		STYLE2D_CANDLESTICK
+		STYLE2D_HIGHLOWCLOSE
+		STYLE2D_HIGHLOW
+		STYLE2D_SPLINE
+		STYLE2D_XY
+		STYLE2D_BUBBLE
+		STYLE2D_PYRAMID
+		STYLE2D_PICTURES
+		STYLE2D_DOUGHNUT
+		STYLE2D_CYLINDER
+		STYLE2D_ROUNDED_BAR
+		STYLE2D_HORIZONTAL_BAR
+		STYLE2D_ACUM_FIXED
+		STYLE2D_XY_DATETIME
+		''' <summary>
+		''' Set explicitly, so inserting a member above shifts only the implicit values up to
+		''' STYLE2D_XY_DATETIME (now 20).
+		''' </summary>
+		STYLE2D_GAUGE = 22
+		STYLE2D_XY_LINE_DATETIME = 21
+		''' <summary>
+		''' Numbering restarts here at 23, making STYLE2D_TORNADO 29 and STYLE2D_HORIZONTAL_LINES
+		''' 30.
+		''' </summary>
+		STYLE2D_XY_SPLINE = 23
+		STYLE2D_XY_SPLINE_DEV
+		STYLE2D_GANTT
+		STYLE2D_RADAR
+		STYLE2D_XY_LINE
+		STYLE2D_SPLINE_AREA
+		STYLE2D_TORNADO
+		STYLE2D_HORIZONTAL_LINES
+
+		STYLE3D_ACUM_BAR = 101
+		STYLE3D_LINE
+		STYLE3D_STACKED_AREA
+		STYLE3D_COLUMN
+		STYLE3D_PIE
+		STYLE3D_DOUGHNUT
+		STYLE3D_CYLINDER
+		STYLE3D_SPLINE
+		STYLE3D_SPLINE_AREA
+		STYLE3D_SPLINE_STACKED_AREA
+		STYLE3D_STACKED_BAR
+		STYLE3D_STACKED_COLUMN
+
+        STYLE3D_XYZ_SCATTER = 120
+        STYLE3D_XYZ_LINE
+        STYLE3D_XYZ_MESH
+        STYLE3D_XYZ_SURFACE
+        STYLE3D_XYZ_SURFACE_TRIANGLE
+    End Enum
+
+
+	Public Enum STYLEALIGNMENT
+		STYLEALIGNMENT_MIDDLE_RIGHT
+		STYLEALIGNMENT_BOTTOM_RIGHT
+		STYLEALIGNMENT_BOTTOM_CENTER
+		STYLEALIGNMENT_BOTTOM_LEFT
+		STYLEALIGNMENT_MIDDLE_LEFT
+		STYLEALIGNMENT_TOP_LEFT
+		STYLEALIGNMENT_TOP_CENTER
+		STYLEALIGNMENT_TOP_RIGHT
+	End Enum
+
+
+	Public Enum STYLECAPTIONLOCATION
+		STYLECAPTIONLOCATION_DEFAULT
+		STYLECAPTIONLOCATION_INSIDE
+		STYLECAPTIONLOCATION_SMART_PLACEMENT
+	End Enum
+
+
+	Public Enum STYLECAPTION
+		STYLECAPTION_STANDARD
+		STYLECAPTION_ROUNDED_SQUARE
+		STYLECAPTION_SHADOWED
+	End Enum
+
+	Public Enum STYLEBACKGROUND
+		STYLEBACKGROUND_SOLID
+		STYLEBACKGROUND_GRADIENT
+		STYLEBACKGROUND_GRADIENT_INVERTED
+		STYLEBACKGROUND_GRADIENT_TUBULAR
+		STYLEBACKGROUND_GRADIENT_TUBULAR_INVERTED
+		STYLEBACKGROUND_TRANSPARENT
+		STYLEBACKGROUND_IMAGE
+	End Enum
+
+	Public Enum LANGUAGE
+		LANG_ENGLISH
+		LANG_SPANISH
+	End Enum
+
+	Public Enum STYLEPOINT
+		STYLEPOINT_CIRCLE_FILLED
+		STYLEPOINT_SQUARE_FILLED
+		STYLEPOINT_TRIANGLE_FILLED
+		STYLEPOINT_SQUARE
+		STYLEPOINT_CIRCLE
+		STYLEPOINT_TRIANGLE
+	End Enum
+
+	Public Enum STYLEWALLBACKGROUND
+		STYLEWALLBACKGROUND_TRANSPARENT
+		STYLEWALLBACKGROUND_BANDS
+		STYLEWALLBACKGROUND_CHESS
+		STYLEWALLBACKGROUND_GRADIENT
+		STYLEWALLBACKGROUND_GRADIENT_INVERTED
+		STYLEWALLBACKGROUND_SOLID
+	End Enum
+
+	Public Enum STYLEWALLS
+		STYLEWALLS_NOWALLS
+		STYLEWALLS_BOXED
+		STYLEWALLS_VISIBLE
+		STYLEWALLS_WIREFRAME
+	End Enum
+
+
+	''' <summary>
+	''' Starts at 1, so a zero-initialized STYLEANIMATION matches no member.
+	''' </summary>
+	Public Enum STYLEANIMATION
+		STYLEANIMATION_RISE=1
+		STYLEANIMATION_WAVE
+	End Enum
+
+	Public Enum STYLE_ORIENTATION
+		ORIENTATION_PORTRAIT
+		ORIENTATION_LANDSCAPE
+	End Enum
+
+	Public Enum STYLEYAXISLOCATION
+		STYLEYAXISLOCATION_LEFT
+		STYLEYAXISLOCATION_RIGHT
+		STYLEYAXISLOCATION_BOTH
+	End Enum
+
+    ''' <summary>
+    ''' Codes are grouped by tens; each spline variant is its base plus 1 (10 to 11, 30 to 31).
+    ''' </summary>
+    Public Enum CALCULATION
+        CALCULATION_NONE=0
+        CALCULATION_AVERAGE=10
+        CALCULATION_AVERAGE_SPLINE=11
+        CALCULATION_PARETO=20
+        CALCULATION_TOP_LINE=30
+        CALCULATION_TOP_SPLINE=31
+    End Enum
+
+    Public Enum SCALEMODE
+        SCALEMODE_AUTOMATIC=0
+        SCALEMODE_FIXED=1
+        SCALEMODE_FIXED_DATETIME=2
+        SCALEMODE_AUTOMATIC_MIN_ZERO=3
+        SCALEMODE_CUSTOM_INTERVALS=4
+    End Enum
+
+
+    ''' <summary>
+    ''' Starts at 1; 0 is not a member.
+    ''' </summary>
+    Public Enum CODE_LANGUAGE
+        VBNET=1
+        CSHARP=2
+    End Enum
+
+    Public Enum DATASOURCE_SCHEME
+        NONE=0
+        XZ_HEADERS_Y_CELLS
+        CELL_VALUES
+        XY
+    End Enum
+
+
+    Public Enum MARKER_LABEL_POSITION
+        AUTOMATIC
+        ALWAYS_RIGHT
+        ALWAYS_LEFT
+    End Enum
+
+    Public Enum HOTSPOT_LABEL_STYLE
+        CLASSIC = 0
+        ROUNDED_RECTANGLE= 1
+    End Enum
+
+    Public Enum SURFACE_GRADIENT_TYPE
+        ONE_COLOR
+        TWO_COLORS_LINEAR_GRADIENT
+        TWO_COLORS_HUE_GRADIENT
+        LIST_OF_COLORS_LINEAR_GRADIENT
+    End Enum
+
+    ''' <summary>
+    ''' Corners pair with colors by index: p0 with color0 through p3 with color3.
+    ''' </summary>
+    Friend Structure Quad
+        dim p0 as PointF
+        dim p1 as PointF
+        dim p2 as PointF
+        dim p3 as PointF
+        dim z as double
+        dim color0 as Color
+        dim color1 as Color
+        dim color2 as Color
+        dim color3 as Color
+    End Structure
+
+    ''' <summary>
+    ''' Unlike Quad, a Tri carries one color for all three points.
+    ''' </summary>
+    Friend Structure Tri
+        dim p0 as PointF
+        dim p1 as PointF
+        dim p2 as PointF
+        dim z as double
+        dim color as Color
+        dim vc as ValueCaption
+    End Structure
+
+End Namespace
