@@ -259,9 +259,9 @@ Namespace CrossingChartsLibrary
         Public Sub TraceLineAddPoint(ByVal point As PointF)
             If Not point = traceLineLastPoint Then
                 traceLineLastPoint = point
-                If traceLinePoints.Length <> chart.m_traceLineLength Then
+                If traceLinePoints.Length <> chart.TraceLineLength Then
                     'REDIMENSIONAR 
-                    ReDim Preserve traceLinePoints(chart.m_traceLineLength - 1)
+                    ReDim Preserve traceLinePoints(chart.TraceLineLength - 1)
                     tlPointIndex = 0
                 End If
                 traceLinePoints(tlPointIndex).p = point
@@ -287,7 +287,7 @@ Namespace CrossingChartsLibrary
 
             ' Comparing squared lengths avoids a square root; a limit of zero or less turns the
             ' jump check off.
-            Dim sq As Single = chart.m_traceLineMaxStepDistance * chart.m_traceLineMaxStepDistance
+            Dim sq As Single = chart.TraceLineMaxStepDistance * chart.TraceLineMaxStepDistance
 
             For i = 1 To max
                 Dim p1 As Integer = tlPointIndex + i
@@ -302,11 +302,11 @@ Namespace CrossingChartsLibrary
 
                     Dim dif As TimeSpan = Now - traceLinePoints(p1).startTime
                     Dim seconds As Single = CSng(dif.TotalSeconds)
-                    If seconds < chart.m_traceLineDuration Then
+                    If seconds < chart.TraceLineDuration Then
                         ' Opacity fades with age and with position in the trail. Example: 10
                         ' slots, 2 second duration, a 0.5 second old point at i = 3 gives 0.75 ×
                         ' 3/9 = 0.25, alpha 64.
-                        Dim opacity As Single = 1.0! - (seconds / chart.m_traceLineDuration)
+                        Dim opacity As Single = 1.0! - (seconds / chart.TraceLineDuration)
                         opacity *= CSng(i) / CSng(max)
                         ' Segments under 1% opacity neither draw nor keep the refresh flag on, so
                         ' redrawing stops once the trail has faded.

@@ -112,6 +112,8 @@ Namespace CrossingChartsLibrary
 	Public Enum LANGUAGE
 		LANG_ENGLISH
 		LANG_SPANISH
+		ENGLISH = LANG_ENGLISH
+		EN = LANG_ENGLISH
 	End Enum
 
 	Public Enum STYLEPOINT
@@ -130,6 +132,7 @@ Namespace CrossingChartsLibrary
 		STYLEWALLBACKGROUND_GRADIENT
 		STYLEWALLBACKGROUND_GRADIENT_INVERTED
 		STYLEWALLBACKGROUND_SOLID
+		STYLEWALLBACKGROUND_NONE = STYLEWALLBACKGROUND_TRANSPARENT
 	End Enum
 
 	Public Enum STYLEWALLS
@@ -137,6 +140,7 @@ Namespace CrossingChartsLibrary
 		STYLEWALLS_BOXED
 		STYLEWALLS_VISIBLE
 		STYLEWALLS_WIREFRAME
+		STYLEWALLS_NONE = STYLEWALLS_NOWALLS
 	End Enum
 
 
@@ -193,6 +197,8 @@ Namespace CrossingChartsLibrary
         XZ_HEADERS_Y_CELLS
         CELL_VALUES
         XY
+        CELLS
+        DATA_CELLS
     End Enum
 
 
@@ -205,6 +211,7 @@ Namespace CrossingChartsLibrary
     Public Enum HOTSPOT_LABEL_STYLE
         CLASSIC = 0
         ROUNDED_RECTANGLE= 1
+        SMARTTAG = CLASSIC
     End Enum
 
     Public Enum SURFACE_GRADIENT_TYPE

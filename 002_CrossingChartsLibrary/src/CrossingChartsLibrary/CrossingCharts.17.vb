@@ -957,7 +957,7 @@ Namespace CrossingChartsLibrary
 
             ' Trend calculations apply only to the XY styles and the single-value 2D styles
             ' listed.
-            If m_CalculationStyle <> STYLECALCULATION.STYLECALCULATION_NONE And _
+            If m_CalculationStyle <> CALCULATION.CALCULATION_NONE And _
                 (m_lngStyle = STYLE2D3D.STYLE2D_XY_LINE_DATETIME Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_XY_DATETIME Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_XY Or _

@@ -159,7 +159,7 @@ Namespace CrossingChartsLibrary
             Return rectReal
         End Function
 
-        Protected Sub m_CalculateColorRampFromItem(ByRef serieIndex As Integer, ByRef itemIndex As Integer, ByRef c1 As Color, ByRef c2 As Color, ByRef c1a As Color, ByRef c2a As Color, ByRef blnSombraTransparente As Boolean, Optional ByRef percentage As Double = 0.2)
+        Protected Sub m_CalculateColorRampFromItem(ByRef serieIndex As Integer, ByRef itemIndex As Integer, ByRef c1 As Color, ByRef c2 As Color, ByRef c1a As Color, ByRef c2a As Color, Optional ByRef blnSombraTransparente As Boolean = True, Optional ByRef percentage As Double = 0.2)
             'Buscamos el color base para dibujarlo
             Dim col As Color
             ' Pie and Gantt styles colour by item index when m_arrSeriesColor is long enough.

@@ -39,13 +39,7 @@ Partial Public Class CrossingCharts
         Dim previousZAxisScaleMaximumNumeric As Double
         Dim previousZAxisScaleMinimumNumeric As Double
 
-        ' Zoom runs only when it is enabled and differs from the identity view (factor 1, all
-        ' offsets 0); otherwise the stored axis limits are drawn as they are.
-        Dim blnApplyZoom As Boolean = Me.m_ZoomEnabled AndAlso _
-                                      (Me.m_ZoomFactor <> 1 OrElse _
-                                       Me.m_ZoomOffsetX <> 0 OrElse _
-                                       Me.m_ZoomOffsetY <> 0 OrElse _
-                                       Me.m_ZoomOffsetZ <> 0)
+        Dim blnApplyZoom As Boolean = Me.m_ZoomApplied()
         Try
             Me.m_surface = m_surface
 
@@ -219,7 +213,7 @@ Partial Public Class CrossingCharts
                             Me.m_RefreshGraphGantt(rectTemp)
                         Case STYLE2D3D.STYLE2D_RADAR
                             Me.m_RefreshGraphRadar(rectTemp)
-                        Case STYLE2D3D.STYLE3D_XYZ_SCATTER_3DLINE, STYLE2D3D.STYLE3D_XYZ_SCATTER_3DBAR, STYLE2D3D.STYLE3D_XYZ_SCATTER_3DAREA, STYLE2D3D.STYLE3D_XYZ_SCATTER_3DBUBBLE, STYLE2D3D.STYLE3D_XYZ_SURFACE
+                        Case STYLE2D3D.STYLE3D_XYZ_SCATTER, STYLE2D3D.STYLE3D_XYZ_LINE, STYLE2D3D.STYLE3D_XYZ_MESH, STYLE2D3D.STYLE3D_XYZ_SURFACE, STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE
                             Me.m_RefreshGraphXYZ(rectTemp)
                         Case Else
                             Me.m_RefreshGraphVertical(rectTemp)
@@ -429,9 +423,9 @@ Partial Public Class CrossingCharts
                     _g.FillPolygon(New SolidBrush(Me.m_HotSpotBackColor), points)
                     _g.DrawPolygon(New Pen(Me.m_BorderColor), points)
                     If liTootipRight Then
-                        _g.DrawString(strLabelText, fuente, New SolidBrush(Me.m_HotSpotColor), CSng(Me.m_caption.X_HotSpot - intWidth - 20), CSng(Me.m_caption.Y_HotSpot - 8))
+                        _g.DrawString(strLabelText, fuente, New SolidBrush(Me.m_HotSpotColor), CInt(Me.m_caption.X_HotSpot - intWidth - 20), CInt(Me.m_caption.Y_HotSpot - 8))
                     Else
-                        _g.DrawString(strLabelText, fuente, New SolidBrush(Me.m_HotSpotColor), CSng(Me.m_caption.X_HotSpot + 25), CSng(Me.m_caption.Y_HotSpot - 8))
+                        _g.DrawString(strLabelText, fuente, New SolidBrush(Me.m_HotSpotColor), CInt(Me.m_caption.X_HotSpot + 25), CInt(Me.m_caption.Y_HotSpot - 8))
                     End If
                 ElseIf Me.m_HotSpotLabelStyle = HOTSPOT_LABEL_STYLE.ROUNDED_RECTANGLE Then
                     If liTootipRight Then

@@ -391,6 +391,146 @@ Partial Public Class CrossingCharts
         End If
     End Sub
 
+    <Description("Extremos de X (elemento 0) e Y (elemento 1), y de Z (elemento 2) para las burbujas")> _
+    Private Sub m_DoCalcMulti2d()
+        ReDim m_arrSeriesAcum(UBound(m_arrSeries))
+        m_SeriesElementExtents(0, m_dblSeriesMinX, m_dblSeriesMaxX)
+        m_ApplyScaleMode(m_XAxisScaleMode, m_XAxisScaleMinimumNumeric, m_XAxisScaleMaximumNumeric, m_XAxisValues, m_dblSeriesMinX, m_dblSeriesMaxX, m_dblSeriesRangeX, m_dblSeriesMiddleX)
+        m_SeriesElementExtents(1, m_dblSeriesMinY, m_dblSeriesMaxY)
+        m_ApplyScaleMode(m_YAxisScaleMode, m_YAxisScaleMinimum, m_YAxisScaleMaximum, m_YAxisValues, m_dblSeriesMinY, m_dblSeriesMaxY, m_dblSeriesRangeY, m_dblSeriesMiddleY)
+        If m_lngStyle = STYLE2D3D.STYLE2D_BUBBLE Then
+            m_SeriesElementExtents(2, m_dblSeriesMinZ, m_dblSeriesMaxZ)
+            m_ApplyScaleMode(SCALEMODE.SCALEMODE_AUTOMATIC, 0, 0, Nothing, m_dblSeriesMinZ, m_dblSeriesMaxZ, m_dblSeriesRangeZ, m_dblSeriesMiddleZ)
+        End If
+    End Sub
+
+    <Description("Fechas extremas del eje X (elemento 0) y extremos de Y (elemento 1)")> _
+    Private Sub m_DoCalcMulti2dDateTime()
+        ReDim m_arrSeriesAcum(UBound(m_arrSeries))
+        m_SeriesDateExtents()
+        m_SeriesElementExtents(1, m_dblSeriesMinY, m_dblSeriesMaxY)
+        m_ApplyScaleMode(m_YAxisScaleMode, m_YAxisScaleMinimum, m_YAxisScaleMaximum, m_YAxisValues, m_dblSeriesMinY, m_dblSeriesMaxY, m_dblSeriesRangeY, m_dblSeriesMiddleY)
+    End Sub
+
+    <Description("Fecha de inicio más temprana y fecha de fin más tardía de las tareas")> _
+    Private Sub m_DoCalcGantt()
+        ReDim m_arrSeriesAcum(UBound(m_arrSeries))
+        m_SeriesDateExtents()
+    End Sub
+
+    ''' <summary>
+    ''' Copies every point (x, y, z) into m_arrDblSeries with its caption, then takes the extents
+    ''' of the three axes. There is one Z division per series.
+    ''' </summary>
+    Private Sub m_DoCalcMultiXYZ()
+        Dim upper As Integer = UBound(m_arrSeries)
+        ReDim m_arrSeriesAcum(upper)
+        ReDim m_arrDblSeries(upper)
+        ReDim m_arrStrValueCaptions(upper)
+        For i As Integer = 0 To upper
+            ReDim m_arrDblSeries(i)(m_arrSeries(i).Count - 1)
+            ReDim m_arrStrValueCaptions(i)(m_arrSeries(i).Count - 1)
+            For j As Integer = 0 To m_arrSeries(i).Count - 1
+                Dim point As Object = m_arrSeries(i)(j)
+                m_arrDblSeries(i)(j) = New Double() {CDbl(point(0)), CDbl(point(1)), CDbl(point(2))}
+                m_arrStrValueCaptions(i)(j) = GetXYZFormattedValueCaption(CDbl(point(0)), CDbl(point(1)), CDbl(point(2)))
+            Next
+        Next
+        m_SeriesElementExtents(0, m_dblSeriesMinX, m_dblSeriesMaxX)
+        m_ApplyScaleMode(m_XAxisScaleMode, m_XAxisScaleMinimumNumeric, m_XAxisScaleMaximumNumeric, m_XAxisValues, m_dblSeriesMinX, m_dblSeriesMaxX, m_dblSeriesRangeX, m_dblSeriesMiddleX)
+        m_SeriesElementExtents(1, m_dblSeriesMinY, m_dblSeriesMaxY)
+        m_ApplyScaleMode(m_YAxisScaleMode, m_YAxisScaleMinimum, m_YAxisScaleMaximum, m_YAxisValues, m_dblSeriesMinY, m_dblSeriesMaxY, m_dblSeriesRangeY, m_dblSeriesMiddleY)
+        m_SeriesElementExtents(2, m_dblSeriesMinZ, m_dblSeriesMaxZ)
+        m_ApplyScaleMode(m_ZAxisScaleMode, m_ZAxisScaleMinimumNumeric, m_ZAxisScaleMaximumNumeric, m_ZAxisValues, m_dblSeriesMinZ, m_dblSeriesMaxZ, m_dblSeriesRangeZ, m_dblSeriesMiddleZ)
+        m_lngNumZ = upper + 1
+        m_blnComputedDoublesValid = True
+    End Sub
+
+    ''' <summary>
+    ''' Smallest and largest numeric element k over every item of every series; 0 and 0 when
+    ''' there is none.
+    ''' </summary>
+    Private Sub m_SeriesElementExtents(ByVal k As Integer, ByRef min As Double, ByRef max As Double)
+        min = Double.MaxValue
+        max = Double.MinValue
+        For Each serie As ArrayList In m_arrSeries
+            For Each item As Object In serie
+                If IsArray(item) AndAlso UBound(item) >= k AndAlso IsNumeric(item(k)) Then
+                    min = Math.Min(min, CDbl(item(k)))
+                    max = Math.Max(max, CDbl(item(k)))
+                End If
+            Next
+        Next
+        If min > max Then
+            min = 0
+            max = 0
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' X axis dates: element 0 of each item, or for Gantt every start and end of its triples
+    ''' {start, end, progress}. A fixed date-time scale, or an applied zoom, takes the scale
+    ''' bounds instead. The span is never zero: an empty one becomes one day.
+    ''' </summary>
+    Private Sub m_SeriesDateExtents()
+        Dim blnGantt As Boolean = (m_lngStyle = STYLE2D3D.STYLE2D_GANTT)
+        m_XAxisMinDateTime = Date.MaxValue
+        m_XAxisMaxDateTime = Date.MinValue
+        For Each serie As ArrayList In m_arrSeries
+            For Each item As Object In serie
+                If IsArray(item) Then
+                    For j As Integer = 0 To If(blnGantt, UBound(item), 0)
+                        If j Mod 3 < 2 AndAlso IsDate(item(j)) Then
+                            If CDate(item(j)) < m_XAxisMinDateTime Then m_XAxisMinDateTime = CDate(item(j))
+                            If CDate(item(j)) > m_XAxisMaxDateTime Then m_XAxisMaxDateTime = CDate(item(j))
+                        End If
+                    Next
+                End If
+            Next
+        Next
+        If (m_XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME Or m_ZoomApplied()) And Not blnGantt Then
+            m_XAxisMinDateTime = m_XAxisScaleMinimumDateTime
+            m_XAxisMaxDateTime = m_XAxisScaleMaximumDateTime
+        End If
+        If m_XAxisMaxDateTime <= m_XAxisMinDateTime Then
+            If m_XAxisMinDateTime > m_XAxisMaxDateTime Then m_XAxisMinDateTime = Date.Today
+            m_XAxisMaxDateTime = m_XAxisMinDateTime.AddDays(1)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The scale-mode rules of m_DoCalc for one axis, given its measured extents: a fixed scale,
+    ''' or an applied zoom, takes the scale bounds; minimum zero sets the minimum to 0; custom
+    ''' intervals widen the extents to every interval value. A range of 0 becomes 1, and the
+    ''' middle is where the axes cross: 0 when both bounds share a sign, else |min|.
+    ''' </summary>
+    Private Sub m_ApplyScaleMode(ByVal mode As SCALEMODE, ByVal scaleMinimum As Double, ByVal scaleMaximum As Double, ByVal intervals() As Double, ByRef min As Double, ByRef max As Double, ByRef range As Double, ByRef middle As Double)
+        If mode = SCALEMODE.SCALEMODE_FIXED Or m_ZoomApplied() Then
+            min = scaleMinimum
+            max = scaleMaximum
+        ElseIf mode = SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO Then
+            min = 0
+        ElseIf mode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
+            min = Math.Min(min, MinArray(intervals))
+            max = Math.Max(max, MaxArray(intervals))
+        End If
+        range = Abs(max - min)
+        If range = 0 Then range = 1
+        middle = If(max * min > 0, 0, Abs(min))
+    End Sub
+
+    ''' <summary>
+    ''' Zoom runs only when it is enabled and differs from the identity view (factor 1, all
+    ''' offsets 0); otherwise the stored axis limits are drawn as they are.
+    ''' </summary>
+    Private Function m_ZoomApplied() As Boolean
+        Return Me.m_ZoomEnabled AndAlso _
+               (Me.m_ZoomFactor <> 1 OrElse _
+                Me.m_ZoomOffsetX <> 0 OrElse _
+                Me.m_ZoomOffsetY <> 0 OrElse _
+                Me.m_ZoomOffsetZ <> 0)
+    End Function
+
 #End Region
 #End Region
 End Class

@@ -402,7 +402,7 @@ Partial Public Class CrossingCharts
 
             Select Case m_CalculationStyle
 
-                Case CALCULATION.CALCULATION_MOVING_AVERAGE, CALCULATION.CALCULATION_TREND_MOVING_AVERAGE
+                Case CALCULATION.CALCULATION_AVERAGE, CALCULATION.CALCULATION_AVERAGE_SPLINE
                     'Recorremos el array y calculamos primeros y últimos elementos
                     For i = 1 To numSerie
                         ' Double.MinValue marks a point where every series holds Nothing. It stays
@@ -508,7 +508,7 @@ Partial Public Class CrossingCharts
 
                 ' Both styles store, for each point, the value with the largest magnitude across
                 ' the series, keeping its sign. For example, 3, -7 and 5 give -7.
-                Case CALCULATION.CALCULATION_LINEAR_REGRESSION, CALCULATION.CALCULATION_CUMULATIVE_AVERAGE
+                Case CALCULATION.CALCULATION_TOP_LINE, CALCULATION.CALCULATION_TOP_SPLINE
                     'Recorremos el array y calculamos primeros y últimos elementos
                     Dim maxValue As Double
                     For i = 1 To numSerie

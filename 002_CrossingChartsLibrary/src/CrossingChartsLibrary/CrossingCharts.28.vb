@@ -240,8 +240,8 @@ Partial Public Class CrossingCharts
     Protected m_ZAxisTitleFont As Font = New Font("Verdana", 11, FontStyle.Bold, GraphicsUnit.Point)
     Protected m_BackgroundImage As Bitmap = Nothing
 
-    Protected m_SeriesPointSize As Dictionary(Of Integer, Single) = Nothing
-    Protected m_SeriesPointStyle As Dictionary(Of Integer, STYLEPOINT) = Nothing
+    Protected m_SeriesPointSize As Integer() = Nothing
+    Protected m_SeriesPointStyle As STYLEPOINT() = Nothing
     Protected m_SurfaceBrushMinBrightness As Double = 0.0
     Protected m_SurfaceBrushMaxBrightness As Double = 1.0
 
@@ -256,7 +256,7 @@ Partial Public Class CrossingCharts
     Protected m_GaugesScaleMinimum() As Double = Nothing
     Protected m_GaugesScaleMaximum() As Double = Nothing
     Protected m_GaugesNumericFormat() As String = Nothing
-    Protected m_GaugesDividersCount() As Long = Nothing
+    Protected m_GaugesDividersCount() As Integer = Nothing
 
     Protected m_GaugesMin() As Double = Nothing
     Protected m_GaugesMax() As Double = Nothing
@@ -265,7 +265,7 @@ Partial Public Class CrossingCharts
     Protected m_FrontLayerShow As Boolean = False
     Protected m_FrontLayerColor As Color = Color.White
 
-    Protected m_DataTableAdditionalRowValues As Collection = Nothing
+    Protected m_DataTableAdditionalRowValues As String() = Nothing
 
     Protected m_blnAnimating As Boolean = False
 
@@ -315,7 +315,7 @@ Partial Public Class CrossingCharts
     ' read-write autoSelect
     Protected m_blnSelectionClearOnMouseClick As Boolean = True
 
-    Protected m_SeriesPointColor As Dictionary(Of Integer, Color) = Nothing
+    Protected m_SeriesPointColor As Color() = Nothing
 
     Protected m_EnableRectangularSelectionOnDrag As Boolean = False
     Protected m_LegendColorChartSteps As Integer = 5

@@ -222,7 +222,7 @@ Partial Public Class CrossingCharts
         sSaveDialog.AddExtension = True
         sSaveDialog.DefaultExt = "PDF"
         ' Every language other than English gets the Spanish strings.
-        If m_BultInDialogLanguage = BUILT_IN_DIALOG_LANGUAGE.English Then
+        If m_BultInDialogLanguage = LANGUAGE.ENGLISH Then
             sSaveDialog.Filter = "PDF format|*.pdf"
             sSaveDialog.Title = "Save chart to file"
         Else

@@ -758,7 +758,7 @@ Partial Public Class CrossingCharts
         ' Activate SVG export mode
         _g.svgMode = True
         Me.RefreshChart()
-        CreateSVG = _g.getSVGText(scaleToFit)
+        CreateSVG = _g.svgText(scaleToFit)
         _g.svgMode = False
     End Function
 
@@ -769,13 +769,15 @@ Partial Public Class CrossingCharts
     ''' </summary>
     Private Function m_CreatePDF(ByVal myImage As Image, ByVal orientation As STYLE_ORIENTATION, ByVal margin As Integer, ByVal center As Boolean) As Byte()
 
-        Dim pdf As New PDFExport.Pdf.PdfDocument
+        Dim pdf As New PdfSharp.Pdf.PdfDocument
 
-        Dim page As PDFExport.Pdf.PdfPage = pdf.AddPage
+        Dim page As PdfSharp.Pdf.PdfPage = pdf.AddPage
 
-        Dim img As PDFExport.Drawing.XImage = PDFExport.Drawing.XImage.FromGdiPlusImage(myImage)
+        Dim pngStream As New MemoryStream
+        myImage.Save(pngStream, Imaging.ImageFormat.Png)
+        Dim img As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromStream(pngStream)
 
-        Dim g As PDFExport.Drawing.XGraphics = PDFExport.Drawing.XGraphics.FromPdfPage(page)
+        Dim g As PdfSharp.Drawing.XGraphics = PdfSharp.Drawing.XGraphics.FromPdfPage(page)
 
         Dim left, top, width, height As Integer
 

@@ -447,7 +447,7 @@ Partial Public Class CrossingCharts
 
 
         Select Case m_lngStyle
-            Case STYLE2D3D.STYLE3D_XYZ_SURFACE, STYLE2D3D.STYLE3D_ISO_SEGMENT
+            Case STYLE2D3D.STYLE3D_XYZ_SURFACE
                 m_blnDataTable = False
                 m_blnLegend = False
                 m_YAxisNumericFormat = "0.00"

@@ -139,8 +139,6 @@ Partial Public Class CrossingCharts
         dblBubbleMaxSizeShow = _g.MeasureString(m_dblSeriesMaxZ.ToString("N"), m_ValuesFont).Width
         If Me.m_lngNumX = 0 Then Exit Sub
 
-        Me.m_CalculateSizeBar(r)
-
         iSerie = UBound(Me.m_arrSeries)
 
         dblAxisXRange = CDbl(r.Width / CDbl(m_lngNumX))
@@ -259,7 +257,6 @@ Partial Public Class CrossingCharts
         Dim enums As IEnumerator
 
         If Me.m_lngNumX = 0 Then Exit Sub
-        Me.m_CalculateSizeBar(r)
 
         iSerie = UBound(Me.m_arrSeries)
         dblAxisXRange = CDbl(r.Width / CDbl(m_lngNumX))

@@ -220,6 +220,7 @@ Partial Public Class CrossingCharts
 #Enable Warning BC42309 ' XML comment tag 'see' contains syntax that is not allowed. Use .NET Framework documentation comment syntax (for example, '<see cref='M:System.Char.ToString'/>') to format a reference to a code element.
 
     Private ignoreClick As Integer
+    Private al As Boolean
     Friend blnRefreshTraceLine As Boolean
 
     Private m_ItemsLocked As Dictionary(Of Integer, Boolean)

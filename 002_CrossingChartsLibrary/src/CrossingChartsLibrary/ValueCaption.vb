@@ -73,6 +73,26 @@ Namespace CrossingChartsLibrary
 
         End Sub
 
+        ''' <summary>The directions are derived from the position and the hot spot.</summary>
+        Public Sub New(ByVal seriesIndex As Integer, ByVal itemIndex As Integer, ByVal sngPosX As Double, ByVal sngPosY As Double, ByVal value As String, ByVal numericValue As Double, ByVal sngHotSpotX As Double, ByVal sngHotSpotY As Double)
+            Me.New(seriesIndex, itemIndex, sngPosX, sngPosY, value, numericValue, sngHotSpotX, sngHotSpotY, 0, 0)
+        End Sub
+
+        ''' <summary>The numeric value is read from value: 0 when it is not a number.</summary>
+        Public Sub New(ByVal seriesIndex As Integer, ByVal itemIndex As Integer, ByVal sngPosX As Double, ByVal sngPosY As Double, ByVal value As String, ByVal sngHotSpotX As Double, ByVal sngHotSpotY As Double)
+            Me.New(seriesIndex, itemIndex, sngPosX, sngPosY, value, If(IsNumeric(value), CDbl(value), 0), sngHotSpotX, sngHotSpotY, 0, 0)
+        End Sub
+
+        ''' <summary>The hot spot is the position itself.</summary>
+        Public Sub New(ByVal seriesIndex As Integer, ByVal itemIndex As Integer, ByVal sngPosX As Double, ByVal sngPosY As Double, ByVal value As String, ByVal numericValue As Double)
+            Me.New(seriesIndex, itemIndex, sngPosX, sngPosY, value, numericValue, sngPosX, sngPosY, 0, 0)
+        End Sub
+
+        ''' <summary>value may be a number or any object; the hot spot is the position itself.</summary>
+        Public Sub New(ByVal seriesIndex As Integer, ByVal itemIndex As Integer, ByVal sngPosX As Double, ByVal sngPosY As Double, ByVal value As Object)
+            Me.New(seriesIndex, itemIndex, sngPosX, sngPosY, CStr(value), If(IsNumeric(value), CDbl(value), 0), sngPosX, sngPosY, 0, 0)
+        End Sub
+
         Public ReadOnly Property seriesIndex() As Integer
             Get
                 Return m_intSeriesIndex
@@ -235,7 +255,7 @@ Namespace CrossingChartsLibrary
             End Set
         End Property
 
-        Public ReadOnly Property Value(ByVal strValueFormat As String) As String
+        Default Public ReadOnly Property Value(ByVal strValueFormat As String) As String
             Get
                 ' A non-empty custom caption takes precedence over the value.
                 If Me.m_strCaption <> "" Then
