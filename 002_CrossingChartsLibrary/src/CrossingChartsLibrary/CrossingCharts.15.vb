@@ -24,9 +24,10 @@ Partial Public Class CrossingCharts
     ''' redrawing after each step, then putting back the snapshot taken at the start. intStart,
     ''' intEnd and intStep are percentages. intStep must be non-zero and point from intStart toward
     ''' intEnd, or the loop never ends or never runs. With 0 to 100 step 30 the frames are 0, 30, 60
-    ''' and 90 percent, and the full data appears only through the restore at the end.
+    ''' and 90 percent, and the full data appears only through the restore at the end. With
+    ''' blnRedrawRestored False the restored data is not redrawn, so the image keeps the last frame.
     ''' </summary>
-    Private Sub m_AnimateOne(ByVal intStart As Double, ByVal intEnd As Double, ByVal style As STYLEANIMATION, ByVal intStep As Double)
+    Private Sub m_AnimateOne(ByVal intStart As Double, ByVal intEnd As Double, ByVal style As STYLEANIMATION, ByVal intStep As Double, Optional ByVal blnRedrawRestored As Boolean = True)
 
         Dim sngSlantXGrow As Double
         Dim sngSlantYGrow As Double
@@ -275,7 +276,7 @@ Partial Public Class CrossingCharts
         m_blnAnimating = False
         ' This final redraw shows the full data even when the last step stopped short of 100
         ' percent.
-        Me.m_RefreshGraph(True)
+        If blnRedrawRestored Then Me.m_RefreshGraph(True)
     End Sub
 
 #End Region

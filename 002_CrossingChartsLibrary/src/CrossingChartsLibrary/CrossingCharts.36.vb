@@ -363,7 +363,7 @@ Partial Public Class CrossingCharts
                 m_blnShowValues = Not (inbXLocation <> intFrames)
             End If
 
-            m_AnimateOne(i, i, style, 1)
+            m_AnimateOne(i, i, style, 1, False)
 
             i = i + 100 / intFrames
 
@@ -385,16 +385,21 @@ Partial Public Class CrossingCharts
 
             ' Write frame
             bw.Write(arrGCE, 0, 8)
-            arrOutput(798) = 135
-            ' The 10 bytes from offset 789 must come before the 768 bytes from offset 13. Every
-            ' frame depends on the quantized GIF keeping this fixed layout.
-            bw.Write(arrOutput, 789, 10)
-            bw.Write(arrOutput, 13, 768)
-            bw.Write(arrOutput, 799, arrOutput.Length - 800)
+            ' The image descriptor (10 bytes) goes before the 768-byte colour table, which becomes
+            ' the frame's local table. GDI+ writes a graphic control extension at 781 and the
+            ' descriptor at 789, with the table at 13; libgdiplus writes the descriptor at 781,
+            ' followed by its own local table. The image data follows the descriptor's table.
+            Dim intDescriptor As Integer = If(arrOutput(781) = 33, 789, 781)
+            Dim intTable As Integer = If((arrOutput(intDescriptor + 9) And 128) = 128, intDescriptor + 10, 13)
+            Dim intData As Integer = If(intTable = 13, intDescriptor + 10, intTable + 768)
+            arrOutput(intDescriptor + 9) = 135
+            bw.Write(arrOutput, intDescriptor, 10)
+            bw.Write(arrOutput, intTable, 768)
+            bw.Write(arrOutput, intData, arrOutput.Length - intData - 1)
 
             ' Check if complete
             If inbXLocation = intFrames Then
-                bw.Write(";")
+                bw.Write(";"c)
             End If
 
             ' Next
