@@ -1,5 +1,4 @@
 Imports System.Text.RegularExpressions
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ChartTests
     Friend Shared Function NewChart(ByVal style As STYLE2D3D) As CrossingCharts
