@@ -85,13 +85,15 @@ Public Class CustomGraphics
 
 
     ''' <summary>
-    ''' Should the GDI commands be sent to the internal svg object as well?
+    ''' Should the GDI commands be sent to the internal svg object as well? Switching it on
+    ''' starts a new, empty SVG document.
     ''' </summary>
     Public Property svgMode() As Boolean
         Get
             Return _svgMode
         End Get
         Set(ByVal value As Boolean)
+            If value And Not _svgMode Then _svg = New SVG(_width, _height)
             _svgMode = value
         End Set
     End Property

@@ -316,7 +316,8 @@ Namespace CrossingChartsLibrary
         End Sub
 
         Public Sub RefreshChart(ByVal canvas As Bitmap)
-
+            ' The chart draws through a graphics context prepared for the canvas.
+            Image = canvas
             m_RefreshGraph(canvas)
         End Sub
 

@@ -751,7 +751,7 @@ Partial Public Class CrossingCharts
 
     ''' <summary>
     ''' Draws the chart once more with svgMode on and reads the SVG text from _g. The order matters:
-    ''' the mode must be on before RefreshChart and still on when getSVGText runs. It is switched
+    ''' the mode must be on before RefreshChart and still on when svgText runs. It is switched
     ''' off only at the end.
     ''' </summary>
     Public Function CreateSVG(ByVal scaleToFit As Boolean) As String
