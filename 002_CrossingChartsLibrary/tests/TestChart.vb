@@ -17,6 +17,14 @@ Public Class TestChart
         OnMouseMove(New MouseEventArgs(button, 0, p.X, p.Y, 0))
     End Sub
 
+    Public Sub OnMouseDownAt(ByVal p As Point)
+        OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+    End Sub
+
+    Public Sub OnMouseUpAt(ByVal p As Point)
+        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+    End Sub
+
     Public Sub ClickAt(ByVal p As Point, Optional ByVal button As MouseButtons = MouseButtons.Left)
         OnMouseDown(New MouseEventArgs(button, 1, p.X, p.Y, 0))
         OnMouseUp(New MouseEventArgs(button, 1, p.X, p.Y, 0))
