@@ -1,6 +1,47 @@
 Imports System.IO
 
+''' <summary>Data in: SeriesFactory, the Excel workbook and the DataGridView binding.</summary>
 Public Class DataTests
+    <Fact>
+    Public Sub SeriesFactoryBuildsSeriesWithTheirLegendsColoursAndTooltips()
+        Dim factory As New SeriesFactory()
+        factory.AddValue(3) : factory.ItemLegend("Jan") : factory.ItemColor(ChartTests.Red) : factory.AddToolTip("three")
+        factory.AddValue(5) : factory.ItemLegend("Feb") : factory.ItemColor(ChartTests.Blue) : factory.AddToolTip("five")
+        factory.NewSerie()
+        factory.AddValue(4) : factory.ItemColor(ChartTests.Red)
+        factory.AddValue(6) : factory.ItemColor(ChartTests.Red)
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        factory.ApplyTo(chart)
+        Assert.Equal({3.0, 5.0}, chart.Series(0).Cast(Of Double)())
+        Assert.Equal({4.0, 6.0}, chart.Series(1).Cast(Of Double)())
+        Assert.Equal({"Jan", "Feb"}, chart.ItemsLegend.Take(2))
+        Assert.Equal(ChartTests.Blue.ToArgb(), chart.ItemColorGet(0, 1).ToArgb())
+        Assert.Equal("five", chart.HotSpotTooltips(0)(1))
+
+        Dim curve As New SeriesFactory()
+        curve.AddPoints(0, 4, 1, Function(x) x * x)
+        Assert.Equal(5, curve.Series(0).Count)
+        Assert.Equal({4.0, 16.0}, curve.Series(0)(4))
+        Dim tasks As New SeriesFactory()
+        tasks.AddTask(#1/1/2024#, #1/9/2024#, 0.25)
+        Assert.Equal(New Object() {#1/1/2024#, #1/9/2024#, 0.25}, tasks.Series(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub GenerateMeshTurnsPointsIntoTriangles()
+        Dim factory As New SeriesFactory()
+        For Each p In {New Double() {0, 1, 0}, New Double() {10, 2, 0}, New Double() {0, 3, 10}, New Double() {10, 4, 10}}
+            factory.AddPoint(p(0), p(1), p(2))
+        Next
+        factory.GenerateMesh()
+        ' Four corners of a square give two triangles, three corners each.
+        Assert.Equal(6, factory.Series(0).Count)
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE)
+        chart.SurfaceBrushStyle = New SolidBrush(ChartTests.Red)
+        factory.ApplyTo(chart)
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 100)
+    End Sub
+
     <Fact>
     Public Sub PointsFromWorkbookBecomeSeriesAndDrawAsXyzScatter()
         Dim factory As New SeriesFactory()
@@ -19,5 +60,59 @@ Public Class DataTests
         For Each caption In {"1.00:2.00:3.00", "4.00:5.00:6.00", "7.00:8.00:9.00"}
             Assert.Contains(caption, svg)
         Next
+    End Sub
+
+    Private Shared Function Grid(ByVal host As Form, ByVal rows()() As Object) As DataGridView
+        Dim view As New DataGridView With {.AllowUserToAddRows = False, .Dock = DockStyle.Bottom}
+        host.Controls.Add(view)
+        For c = 0 To rows(0).Length - 1
+            view.Columns.Add("c" & c, "C" & c)
+        Next
+        For Each row In rows
+            view.Rows.Add(row)
+        Next
+        Return view
+    End Function
+
+    <Fact>
+    Public Sub DataGridViewFeedsTheChartAndTakesItsEdits()
+        Dim chart As New TestChart(STYLE2D3D.STYLE2D_BAR)
+        Dim view = Grid(chart.Host, {New Object() {1, 4}, New Object() {2, 5}, New Object() {3, 6}})
+        chart.DataSourceMode = DATASOURCE_SCHEME.CELL_VALUES
+        chart.DataSource = view
+        Assert.Equal({1.0, 2.0, 3.0}, chart.Series(0).Cast(Of Double)())
+        Assert.Equal({4.0, 5.0, 6.0}, chart.Series(1).Cast(Of Double)())
+
+        view(1, 2).Value = 9
+        Assert.Equal(9.0, chart.Series(1)(2))
+
+        chart.RefreshChart()
+        chart.SelectionAddItem(0, 1)
+        chart.SelectionOpAdd(0, 10)
+        Assert.Equal(12.0, Val(view(1, 0).Value))
+    End Sub
+
+    <Fact>
+    Public Sub DataSourceModesReadTheGridTheirOwnWay()
+        Dim chart As New TestChart(STYLE2D3D.STYLE2D_XY)
+        Dim view = Grid(chart.Host, {New Object() {1, 10}, New Object() {2, 20}})
+        chart.DataSource = view
+        chart.DataSourceMode = DATASOURCE_SCHEME.XY
+        Assert.Single(chart.Series)
+        Assert.Equal({2.0, 20.0}, chart.Series(0)(1))
+
+        view.Columns(0).HeaderCell.Value = "5"
+        view.Columns(1).HeaderCell.Value = "6"
+        view.Rows(0).HeaderCell.Value = "7"
+        view.Rows(1).HeaderCell.Value = "8"
+        chart.Style = STYLE2D3D.STYLE3D_XYZ_SURFACE
+        chart.DataSourceMode = DATASOURCE_SCHEME.XZ_HEADERS_Y_CELLS
+        ' One series a row: x from the column header, y from the cell, z from the row header.
+        Assert.Equal(2, chart.Series.Length)
+        Assert.Equal({6.0, 20.0, 8.0}, chart.Series(1)(1))
+
+        chart.DataSourceMode = DATASOURCE_SCHEME.NONE
+        view(1, 1).Value = 99
+        Assert.Equal({6.0, 20.0, 8.0}, chart.Series(1)(1))
     End Sub
 End Class
