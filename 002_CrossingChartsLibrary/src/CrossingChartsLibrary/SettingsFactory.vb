@@ -70,10 +70,10 @@ Namespace CrossingChartsLibrary
         s &= " type=""" & type.Name & """ count=""" & c & """>" & vbCrLf
 
         If lang = CODE_LANGUAGE.VBNET Then
-          ' The generic argument is the runtime type of the first element.
-          code &= " " & newKW & " List(Of " & list(0).[GetType]().Name & ")"
+          ' The element type is the list's generic argument, so an empty list is written too.
+          code &= " " & newKW & " List(Of " & type.GetGenericArguments()(0).Name & ")"
         Else
-          code &= " " & newKW & " List<" & list(0).[GetType]().Name & ">()"
+          code &= " " & newKW & " List<" & type.GetGenericArguments()(0).Name & ">()"
         End If
         code &= " {"
         For i As Integer = 1 To c
