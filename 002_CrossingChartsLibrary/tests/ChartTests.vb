@@ -158,7 +158,7 @@ Public Class ChartTests
         chart.SeriesFromString = "10,20,30"
         chart.SeriesColor = {Blue}
         chart.ShowSolidColors = True
-        Dim line As New CrossingCharts With {.Style = STYLE2D3D.STYLE2D_LINE, .SeriesFromString = "30,10,20"}
+        Dim line As New CrossingCharts With {.Style = STYLE2D3D.STYLE2D_LINE, .SeriesFromString = "30,10,20", .SeriesColor = {Color.Gray}}
         line.SeriesLineStyle = {New Pen(Red, 4)}
         chart.ChartAdd(line)
         Assert.Equal(2, chart.ChartCount())
@@ -175,6 +175,7 @@ Public Class ChartTests
     Public Sub ItemColoursAndPositionsFollowTheItem()
         Dim chart = NewChart(STYLE2D3D.STYLE2D_BAR)
         chart.SeriesFromString = "10,20,30"
+        chart.SeriesColor = {Color.Gray}
         chart.ShowSolidColors = True
         chart.ItemColorSet(0, 1, Red)
         Assert.Equal(Red.ToArgb(), chart.ItemColorGet(0, 1).ToArgb())

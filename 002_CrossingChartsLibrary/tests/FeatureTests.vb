@@ -1,0 +1,95 @@
+''' <summary>Triangulated surfaces, calculation lines, additional markers and their trace line.</summary>
+Public Class FeatureTests
+    <Fact>
+    Public Sub TriangulationCoversThePointsAndTheSurfaceShadesByHeight()
+        Dim dt As New DelaunayTriangulation()
+        dt.AssignData(New ArrayList From {New Double() {0, 0, 0}, New Double() {10, 0, 0}, New Double() {0, 0, 10}, New Double() {10, 0, 10}, New Double() {5, 9, 5}})
+        dt.DoTriangulation()
+        ' A square with its centre gives four triangles, each with the centre as a corner.
+        Dim corners = dt.getPoints.Cast(Of Double()).ToList()
+        Assert.Equal(12, corners.Count)
+        Assert.Equal(4, corners.Where(Function(p) p(1) = 9).Count())
+
+        Dim factory As New SeriesFactory()
+        For x = 0 To 20 Step 5
+            For z = 0 To 20 Step 5
+                factory.AddPoint(x, x + z, z)
+            Next
+        Next
+        factory.GenerateMesh()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE)
+        chart.SurfaceGradientType = SURFACE_GRADIENT_TYPE.TWO_COLORS_HUE_GRADIENT
+        chart.SurfaceGradientHueStart = New HsbColorUtil(0, 0.5, 1)
+        chart.SurfaceGradientHueEnd = New HsbColorUtil(240, 0.5, 1)
+        factory.ApplyTo(chart)
+        Dim triangles = Enumerable.Range(0, factory.Series(0).Count \ 3).Select(Function(t) t * 3)
+        Dim height = Function(i As Integer) Enumerable.Range(i, 3).Sum(Function(k) CType(factory.Series(0)(k), Double())(1))
+        Dim low = chart.GetTriSurfaceColorByIndexes(0, triangles.OrderBy(height).First())
+        Dim high = chart.GetTriSurfaceColorByIndexes(0, triangles.OrderBy(height).Last())
+        Assert.True(low.R > 200 AndAlso low.B < 100, low.ToString())
+        Assert.True(high.B > 200 AndAlso high.R < 100, high.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub CalculationLineIsDrawnAndTheTrendLineFitsTheSeries()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        chart.SeriesFromString = "10,40,20;30,20,10"
+        chart.SeriesColor = {Color.Gray, Color.Gray}
+        chart.CalculationLineStyle = New Pen(ChartTests.Red, 3)
+        chart.Calculation = CALCULATION.CALCULATION_AVERAGE
+        chart.RefreshChart()
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 100)
+        chart.Calculation = CALCULATION.CALCULATION_NONE
+        chart.RefreshChart()
+        Assert.Equal(0, ChartTests.PixelsNear(chart.Image, ChartTests.Red))
+
+        chart.Style = STYLE2D3D.STYLE2D_XY
+        chart.Series = {New ArrayList From {New Double() {0, 1}, New Double() {1, 3}, New Double() {2, 5}}}
+        Dim trend = chart.CalculationTrendLine(0)
+        Assert.Equal(2.0, trend.b, 9)
+        Assert.Equal(1.0, trend.a, 9)
+        Assert.Equal(5.0, trend.y2, 9)
+    End Sub
+
+    Private Shared Function ScatterChart() As CrossingCharts
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SCATTER)
+        chart.ShowValues = False
+        chart.Series = {New ArrayList From {New Double() {0, 0, 0}, New Double() {10, 10, 10}}}
+        chart.SeriesColor = {Color.Gray}
+        chart.RefreshChart()
+        Return chart
+    End Function
+
+    <Fact>
+    Public Sub MarkersAreDrawnAtTheirValuesWithTheirLabels()
+        Dim chart = ScatterChart()
+        Dim marker = chart.AdditionalMarkersManager.SetMarker(0, 5, 5, 5, STYLEPOINT.STYLEPOINT_SQUARE_FILLED, ChartTests.Red, 12, True)
+        marker.SetLabel("probe", New Font("DejaVu Sans", 9), 10, -10, Color.Black, Color.White, Color.Black, 0, Color.Gray)
+        chart.RefreshChart()
+        Assert.Equal(chart.GetScreenPositionByXYZValues(5, 5, 5), marker.screenPosition)
+        Assert.Equal(ChartTests.Red.ToArgb(), chart.Image.GetPixel(marker.screenPosition.X, marker.screenPosition.Y).ToArgb())
+        Assert.False(marker.labelScreenRect.IsEmpty)
+        marker.visible = False
+        chart.RefreshChart()
+        Assert.Equal(0, ChartTests.PixelsNear(chart.Image, ChartTests.Red))
+    End Sub
+
+    <Fact>
+    Public Sub TraceLineFollowsAMovingMarker()
+        Dim chart = ScatterChart()
+        chart.TraceLineEnabled = True
+        chart.TraceLineColor = ChartTests.Blue
+        chart.TraceLineWidth = 3
+        Dim marker = chart.AdditionalMarkersManager.SetMarker(0, 0, 0, 0, STYLEPOINT.STYLEPOINT_CIRCLE, Color.Black, 4, True)
+        marker.traceLine = True
+        For i = 0 To 10
+            chart.AdditionalMarkersManager.SetMarker(0, i, i, i, STYLEPOINT.STYLEPOINT_CIRCLE, Color.Black, 4, True)
+            chart.SelectionRefresh()
+        Next
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Blue) > 50)
+        chart.TraceLineEnabled = False
+        chart.AdditionalMarkersManager.TraceLineClear()
+        chart.RefreshChart()
+        Assert.Equal(0, ChartTests.PixelsNear(chart.Image, ChartTests.Blue))
+    End Sub
+End Class
