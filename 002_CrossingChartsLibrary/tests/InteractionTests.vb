@@ -39,6 +39,12 @@ Public Class InteractionTests
         Assert.Equal({"click 0,1"}, events)
         Assert.True(chart.SelectionContains(0, 1))
         Assert.Equal(1, chart.SelectionItems.Count)
+        ' A click with no item hovered first finds the item itself and offers it to the host.
+        AddHandler chart.SelectionMouseAdd, Sub(g, s, i, ByRef cancel) events.Add("add " & s & "," & i)
+        chart.MouseAt(New Point(2, 2))
+        chart.ClickAt(chart.GetScreenPositionByIndexes(1, 0))
+        Assert.Equal({"click 0,1", "add 1,0", "click 1,0"}, events)
+        Assert.True(chart.SelectionContains(1, 0))
     End Sub
 
     <Fact>
