@@ -400,7 +400,7 @@ Partial Public Class CrossingCharts
         m_ApplyScaleMode(m_YAxisScaleMode, m_YAxisScaleMinimum, m_YAxisScaleMaximum, m_YAxisValues, m_dblSeriesMinY, m_dblSeriesMaxY, m_dblSeriesRangeY, m_dblSeriesMiddleY)
         If m_lngStyle = STYLE2D3D.STYLE2D_BUBBLE Then
             m_SeriesElementExtents(2, m_dblSeriesMinZ, m_dblSeriesMaxZ)
-            m_ApplyScaleMode(SCALEMODE.SCALEMODE_AUTOMATIC, 0, 0, Nothing, m_dblSeriesMinZ, m_dblSeriesMaxZ, m_dblSeriesRangeZ, m_dblSeriesMiddleZ)
+            m_ApplyScaleMode(SCALEMODE.SCALEMODE_AUTOMATIC, m_dblSeriesMinZ, m_dblSeriesMaxZ, Nothing, m_dblSeriesMinZ, m_dblSeriesMaxZ, m_dblSeriesRangeZ, m_dblSeriesMiddleZ)
         End If
     End Sub
 

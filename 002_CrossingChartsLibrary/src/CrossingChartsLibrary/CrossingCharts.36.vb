@@ -300,8 +300,8 @@ Partial Public Class CrossingCharts
     End Sub
 
     ''' <summary>
-    ''' Builds the GIF by hand. Each frame is quantized to its own GIF, and pieces at fixed byte
-    ''' offsets are copied into one output stream. It renders intFrames + 1 frames; for intFrames =
+    ''' Builds the GIF by hand. Each frame is quantized to its own GIF, and its pieces are
+    ''' copied into one output stream. It renders intFrames + 1 frames; for intFrames =
     ''' 4, the animation steps are 0, 25, 50, 75 and 100.
     ''' </summary>
     Public Function CreateAnimatedGIF(ByVal intFrames As Integer, ByVal intSpeed As Integer, ByVal blnLoop As Boolean, ByVal style As STYLEANIMATION) As Image
