@@ -43,7 +43,7 @@ Public Class CustomGraphics
     End Sub
 
     ''' <summary>
-    ''' Must run before any drawing or svgText, because _svg is created only here. Each call
+    ''' Must run before any drawing or svgText, because _svg is first created here. Each call
     ''' discards earlier SVG content and transform state, but svgMode keeps its value.
     ''' </summary>
     Public Sub Prepare(ByVal g As Graphics, ByVal width As Integer, ByVal height As Integer)
