@@ -174,16 +174,22 @@ Public Class ChartTests
     <Fact>
     Public Sub ItemColoursAndPositionsFollowTheItem()
         Dim chart = NewChart(STYLE2D3D.STYLE2D_BAR)
-        chart.SeriesFromString = "10,20,30"
-        chart.SeriesColor = {Color.Gray}
+        chart.SeriesFromString = "10,20,30;15,25,35"
+        chart.SeriesColor = {Blue, Color.Lime}
         chart.ShowSolidColors = True
+        chart.RefreshChart()
+        Dim bluePixels = PixelsNear(chart.Image, Blue), limePixels = PixelsNear(chart.Image, Color.Lime)
         chart.ItemColorSet(0, 1, Red)
         Assert.Equal(Red.ToArgb(), chart.ItemColorGet(0, 1).ToArgb())
         chart.RefreshChart()
         Assert.True(PixelsNear(chart.Image, Red) > 1000)
+        ' The other bars keep their series colours.
+        Assert.True(PixelsNear(chart.Image, Blue) > bluePixels / 2)
+        Assert.Equal(limePixels, PixelsNear(chart.Image, Color.Lime))
         chart.ItemColorRemove(0, 1)
         chart.RefreshChart()
         Assert.Equal(0, PixelsNear(chart.Image, Red))
+        Assert.Equal(bluePixels, PixelsNear(chart.Image, Blue))
 
         chart.Style = STYLE2D3D.STYLE3D_XYZ_SCATTER
         chart.Series = {New ArrayList From {New Double() {0, 0, 0}, New Double() {4, 4, 4}}}

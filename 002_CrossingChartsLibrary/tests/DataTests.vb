@@ -28,6 +28,37 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub SeriesFactoryItemsWithoutAColourTakeTheSeriesColour()
+        Dim factory As New SeriesFactory()
+        factory.AddValue(10) : factory.AddValue(20) : factory.AddValue(30) : factory.ItemColor(ChartTests.Red)
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        chart.SeriesColor = {ChartTests.Blue}
+        chart.ShowSolidColors = True
+        factory.ApplyTo(chart)
+        ' Bar 1 (20) stands in the series colour, bar 2 (30) in its own.
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Blue) > 3000)
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 3000)
+    End Sub
+
+    <Fact>
+    Public Sub SeriesFactoryCaptionsFollowTheValuesFromTheFirst()
+        Dim factory As New SeriesFactory()
+        For Each v In {10, 20, 30}
+            factory.AddValue(v)
+        Next
+        For Each caption In {"a $$", "b $$", "c $$"}
+            factory.AddValueCaption(caption)
+        Next
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        chart.ShowDataTable = False
+        factory.ApplyTo(chart)
+        Dim svg = chart.CreateSVG(False)
+        For Each caption In {">a 10.00<", ">b 20.00<", ">c 30.00<"}
+            Assert.Contains(caption, svg)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub GenerateMeshTurnsPointsIntoTriangles()
         Dim factory As New SeriesFactory()
         For Each p In {New Double() {0, 1, 0}, New Double() {10, 2, 0}, New Double() {0, 3, 10}, New Double() {10, 4, 10}}
@@ -60,6 +91,17 @@ Public Class DataTests
         For Each caption In {"1.00:2.00:3.00", "4.00:5.00:6.00", "7.00:8.00:9.00"}
             Assert.Contains(caption, svg)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub WorkbookWithoutSeriesZeroLeavesItEmpty()
+        Dim factory As New SeriesFactory()
+        ' Sheet1: (1,1,2,3), (2,4,5,6), (1,7,8,9).
+        factory.AddPointsFromFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "series1and2.xls"))
+        Assert.Equal(3, factory.Series.Length)
+        Assert.Empty(factory.Series(0))
+        Assert.Equal({New Double() {1, 2, 3}, New Double() {7, 8, 9}}, factory.Series(1).Cast(Of Double()))
+        Assert.Equal({New Double() {4, 5, 6}}, factory.Series(2).Cast(Of Double()))
     End Sub
 
     Private Shared Function Grid(ByVal host As Form, ByVal rows()() As Object) As DataGridView

@@ -169,12 +169,12 @@ Namespace CrossingChartsLibrary
             Else
                 col = m_arrSeriesColor(serieIndex)
             End If
-            ' A per-item colour in m_ItemsColor overrides both of the choices above. Missing rows
-            ' or short rows fall back to them.
+            ' A per-item colour in m_ItemsColor overrides both of the choices above. Missing rows,
+            ' short rows and entries that hold no colour (alpha 0) fall back to them.
             If IsArray(m_ItemsColor) Then
                 If m_ItemsColor.Length > serieIndex Then
                     If m_ItemsColor(serieIndex) IsNot Nothing Then
-                        If m_ItemsColor(serieIndex).Length > itemIndex Then
+                        If m_ItemsColor(serieIndex).Length > itemIndex AndAlso m_ItemsColor(serieIndex)(itemIndex).A > 0 Then
                             col = m_ItemsColor(serieIndex)(itemIndex)
                         End If
                     End If

@@ -52,15 +52,17 @@ Namespace CrossingChartsLibrary
             ' This tests series 0, not the current series. While series 0 is empty, calls add
             ' nothing. Once it holds items, every call adds a series, even right after an empty
             ' one.
-            If arrSeries(0) Is Nothing OrElse arrSeries(0).Count <> 0 Then
-                index += 1
-                ReDim Preserve arrSeries(index)
-                arrSeries(index) = New ArrayList
-                ReDim Preserve arrToolTips(index)
-                arrToolTips(index) = New ArrayList
-                ReDim Preserve arrColors(index)
-                arrColors(index) = New List(Of Color)
-            End If
+            If arrSeries(0) Is Nothing OrElse arrSeries(0).Count <> 0 Then AddSerie()
+        End Sub
+
+        Private Sub AddSerie()
+            index += 1
+            ReDim Preserve arrSeries(index)
+            arrSeries(index) = New ArrayList
+            ReDim Preserve arrToolTips(index)
+            arrToolTips(index) = New ArrayList
+            ReDim Preserve arrColors(index)
+            arrColors(index) = New List(Of Color)
         End Sub
 
         Public Sub SerieLineStyle(ByVal p As Pen)
@@ -84,9 +86,8 @@ Namespace CrossingChartsLibrary
         End Sub
 
         Public Sub AddValueCaption(ByVal s As String)
-            ' After Reset the array has length 1, so the first caption lands at index 1 and index
-            ' 0 stays Nothing.
-            Dim nValues As Integer = arrValuesCaptions.Length
+            ' After Reset the array holds one empty slot: the first caption takes it as index 0.
+            Dim nValues As Integer = If(valuesCaptions_set, arrValuesCaptions.Length, 0)
             ReDim Preserve arrValuesCaptions(nValues)
             arrValuesCaptions(nValues) = s
             valuesCaptions_set = True
@@ -358,7 +359,7 @@ Namespace CrossingChartsLibrary
             ' current series. Rows with a negative number are never added.
             For ss = 0 To n
                 Do While arrSeries.Length <= ss
-                    NewSerie()
+                    AddSerie()
                 Loop
                 For Each rec As Double() In records
                     If rec(0) = ss Then
