@@ -119,19 +119,27 @@ Public Class DataTests
     <Fact>
     Public Sub DataGridViewFeedsTheChartAndTakesItsEdits()
         Dim chart As New TestChart(STYLE2D3D.STYLE2D_BAR)
-        Dim view = Grid(chart.Host, {New Object() {1, 4}, New Object() {2, 5}, New Object() {3, 6}})
+        Dim view = Grid(chart.Host, {New Object() {1, 2, 3}, New Object() {4, 5, 6}})
         chart.DataSourceMode = DATASOURCE_SCHEME.CELL_VALUES
         chart.DataSource = view
+        ' A row is a series, its cells the items.
         Assert.Equal({1.0, 2.0, 3.0}, chart.Series(0).Cast(Of Double)())
         Assert.Equal({4.0, 5.0, 6.0}, chart.Series(1).Cast(Of Double)())
 
-        view(1, 2).Value = 9
+        view(2, 1).Value = 9
         Assert.Equal(9.0, chart.Series(1)(2))
 
         chart.RefreshChart()
         chart.SelectionAddItem(0, 1)
         chart.SelectionOpAdd(0, 10)
         Assert.Equal(12.0, Val(view(1, 0).Value))
+        chart.DataSourceReload()
+        Assert.Equal(12.0, chart.Series(0)(1))
+
+        chart.RefreshChart()
+        view.CurrentCell = view(2, 1)
+        Assert.True(chart.SelectionContains(1, 2))
+        Assert.Equal(1, chart.SelectionItems.Count)
     End Sub
 
     <Fact>
@@ -156,5 +164,30 @@ Public Class DataTests
         chart.DataSourceMode = DATASOURCE_SCHEME.NONE
         view(1, 1).Value = 99
         Assert.Equal({6.0, 20.0, 8.0}, chart.Series(1)(1))
+    End Sub
+
+    <Fact>
+    Public Sub EmptyCellsAreLeftOutOfSurfacesOnlyWhenHidden()
+        Dim chart As New TestChart(STYLE2D3D.STYLE3D_XYZ_SURFACE)
+        chart.SurfaceBrushStyle = New SolidBrush(ChartTests.Red)
+        chart.ShowValues = False
+        Dim view = Grid(chart.Host, {New Object() {Nothing, 6, 7}, New Object() {6, 7, 8}, New Object() {7, 8, 9}})
+        For i = 0 To 2
+            view.Columns(i).HeaderCell.Value = CStr(i)
+            view.Rows(i).HeaderCell.Value = CStr(i)
+        Next
+        chart.SurfaceHideEmptyValues = True
+        chart.DataSourceMode = DATASOURCE_SCHEME.XZ_HEADERS_Y_CELLS
+        chart.DataSource = view
+        chart.RefreshChart()
+        Assert.Equal({6.0, 9.0}, {chart.YAxisScaleMinimumCalculated, chart.YAxisScaleMaximumCalculated})
+        Dim hidden = ChartTests.PixelsNear(chart.Image, ChartTests.Red)
+
+        chart.SurfaceHideEmptyValues = False
+        chart.RefreshChart()
+        Assert.Equal({0.0, 0.0, 0.0}, chart.Series(0)(0))
+        Assert.Equal(0.0, chart.YAxisScaleMinimumCalculated)
+        ' The quad at the empty corner is drawn again.
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > hidden)
     End Sub
 End Class

@@ -30,6 +30,30 @@ Public Class FeatureTests
         Assert.True(high.B > 200 AndAlso high.R < 100, high.ToString())
     End Sub
 
+    <Theory>
+    <InlineData(STYLE2D3D.STYLE3D_XYZ_SURFACE)>
+    <InlineData(STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE)>
+    Public Sub SurfacesDrawValuesOfZeroLikeAnyOther(ByVal style As STYLE2D3D)
+        ' The same surface, once with heights 0..2 and once lifted to 1..3, covers the same area.
+        Dim area = Function(lift As Double)
+                       Dim chart = ChartTests.NewChart(style)
+                       chart.SurfaceBrushStyle = New SolidBrush(ChartTests.Red)
+                       chart.ShowValues = False
+                       Dim factory As New SeriesFactory()
+                       For z = 0 To 3
+                           If z > 0 And style = STYLE2D3D.STYLE3D_XYZ_SURFACE Then factory.NewSerie()
+                           For x = 0 To 3
+                               factory.AddPoint(x, lift + (x * z) Mod 3, z)
+                           Next
+                       Next
+                       If style = STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE Then factory.GenerateMesh()
+                       factory.ApplyTo(chart)
+                       Return ChartTests.PixelsNear(chart.Image, ChartTests.Red)
+                   End Function
+        Dim lifted = area(1)
+        Assert.InRange(area(0), lifted * 0.95, lifted * 1.05)
+    End Sub
+
     <Fact>
     Public Sub CalculationLineIsDrawnAndTheTrendLineFitsTheSeries()
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)

@@ -447,15 +447,15 @@ Partial Public Class CrossingCharts
     End Sub
 
     ''' <summary>
-    ''' Smallest and largest numeric element k over every item of every series; 0 and 0 when
-    ''' there is none.
+    ''' Smallest and largest numeric element k over every item of every series, empty values
+    ''' (NULL_VALUE) left out; 0 and 0 when there is none.
     ''' </summary>
     Private Sub m_SeriesElementExtents(ByVal k As Integer, ByRef min As Double, ByRef max As Double)
         min = Double.MaxValue
         max = Double.MinValue
         For Each serie As ArrayList In m_arrSeries
             For Each item As Object In serie
-                If IsArray(item) AndAlso UBound(item) >= k AndAlso IsNumeric(item(k)) Then
+                If IsArray(item) AndAlso UBound(item) >= k AndAlso IsNumeric(item(k)) AndAlso CDbl(item(k)) <> NULL_VALUE Then
                     min = Math.Min(min, CDbl(item(k)))
                     max = Math.Max(max, CDbl(item(k)))
                 End If

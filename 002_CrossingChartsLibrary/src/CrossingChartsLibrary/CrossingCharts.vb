@@ -23,7 +23,8 @@ Partial Public Class CrossingCharts
     Private m_arrLegendCaptions() As String
     Private m_arrLegendColors() As Brush
 
-    Private NULL_VALUE As Double
+    ' Marks an empty value: no datum takes it.
+    Private NULL_VALUE As Double = Double.MinValue
 
     Friend WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
     '---------------------------------------------------------------------------------------------

@@ -394,13 +394,14 @@ Namespace CrossingChartsLibrary
                 ' CELLS and DATA_CELLS add nothing.
                 Case DATASOURCE_SCHEME.CELLS
                 Case DATASOURCE_SCHEME.CELL_VALUES
-                    For xColumn As Integer = 0 To grid.Columns.Count - 1
-                        If grid.Columns(xColumn).Visible Then
+                    ' Each visible row is a series and each visible column's cell its item.
+                    For yRow As Integer = 0 To grid.Rows.Count - 1
+                        ' NewRowIndex is the placeholder row for new entries; it is -1 when the
+                        ' grid has none.
+                        If grid.Rows(yRow).Visible And Not yRow = grid.NewRowIndex Then
                             Me.NewSerie()
-                            For yRow As Integer = 0 To grid.Rows.Count - 1
-                                ' NewRowIndex is the placeholder row for new entries; it is -1
-                                ' when the grid has none.
-                                If grid.Rows(yRow).Visible And Not yRow = grid.NewRowIndex Then
+                            For xColumn As Integer = 0 To grid.Columns.Count - 1
+                                If grid.Columns(xColumn).Visible Then
                                     ' Cell values go straight to AddValue without ConvToDouble, so
                                     ' nullValue is not applied in this mode.
                                     Me.AddValue(grid(xColumn, yRow).Value)
