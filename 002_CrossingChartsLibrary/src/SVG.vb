@@ -136,7 +136,7 @@ Public Class SVG
         If (sf.FormatFlags And StringFormatFlags.DirectionVertical) <> 0 Then
             text2 += " glyph-orientation-vertical=""90"""
         End If
-        text2 += ">" & text & "</text>"
+        text2 += ">" & Security.SecurityElement.Escape(text) & "</text>"
         xml &= text2
     End Sub
     Public Sub DrawPath(ByVal path As Drawing2D.GraphicsPath, ByVal pen As Pen, ByVal brush As Brush)
@@ -166,7 +166,7 @@ Public Class SVG
         ' The SVG rotate attribute turns each glyph on its own, not the whole line. The colour is
         ' written as the stroke.
         text2 &= " stroke=""rgb(" & c.R & "," & c.G & "," & c.B & ")"" rotate=""" & rotation & """"
-        text2 += ">" & text & "</text>"
+        text2 += ">" & Security.SecurityElement.Escape(text) & "</text>"
         xml &= text2
     End Sub
 
@@ -389,8 +389,7 @@ Public Class SVG
     Public Sub FillPie(ByVal brush As Brush, ByVal rect As Rectangle, ByVal startAngle As Single, ByVal sweepAngle As Single)
         Dim path As New Drawing2D.GraphicsPath
         path.AddPie(rect, startAngle, sweepAngle)
-        ' brush must be a LinearGradientBrush. The wedge is filled with its first colour only.
-        mAddPath(path, Nothing, New SolidBrush(CType(brush, Drawing2D.LinearGradientBrush).LinearColors(0)))
+        mAddPath(path, Nothing, brush)
     End Sub
 
     Public Sub DrawPie(ByVal pen As Pen, ByVal rect As Rectangle, ByVal startAngle As Single, ByVal sweepAngle As Single)

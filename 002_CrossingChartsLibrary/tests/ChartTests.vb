@@ -85,6 +85,20 @@ Public Class ChartTests
     End Sub
 
     <Fact>
+    Public Sub ThreeDPieLeavesOutTheRingsWithNoRoom()
+        ' The data table and each series' depth leave no height to some rings, or to all.
+        For Each size In {New Integer() {400, 55, 3}, New Integer() {300, 30, 3}, New Integer() {200, 30, 1}, New Integer() {400, 40, 3}}
+            Dim chart = NewChart(STYLE2D3D.STYLE3D_PIE)
+            chart.Size = New Size(600, size(0))
+            chart.Depth = size(1)
+            chart.SeriesFromString = String.Join(";", Enumerable.Repeat("10,20,30,40", size(2)))
+            Dim svg = chart.CreateSVG(False)
+            ' At depth 40 the rings of series 0 and 1 fit.
+            If size(1) = 40 Then Assert.Equal(2, Regex.Matches(svg, ">Item 1 \(10%\)<").Count)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SeriesInAndValueUpdatesReachTheChart()
         Dim chart = NewChart(STYLE2D3D.STYLE2D_LINE)
         chart.SeriesFromString = "1,2,3;4,5"

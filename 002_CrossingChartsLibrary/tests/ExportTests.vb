@@ -1,6 +1,8 @@
+Imports System.CodeDom.Compiler
 Imports System.Drawing.Imaging
 Imports System.IO
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 ''' <summary>Exports (PNG, PDF, animated GIF), settings and animation.</summary>
 Public Class ExportTests
@@ -59,6 +61,70 @@ Public Class ExportTests
         gif.Save(ms, ImageFormat.Gif)
         ms.Position = 0
         Assert.Equal(5, Image.FromStream(ms).GetFrameCount(FrameDimension.Time))
+    End Sub
+
+    <Fact>
+    Public Sub SvgTextIsWrittenAsXmlText()
+        Dim chart = BarChart()
+        chart.Title = "Sales & costs <2024>"
+        Dim svg = Xml.Linq.XDocument.Parse(chart.CreateSVG(False))
+        Assert.Contains(svg.Descendants().Where(Function(e) e.Name.LocalName = "text"), Function(e) e.Value = "Sales & costs <2024>")
+    End Sub
+
+    Private Shared ReadOnly SliceColours As Color() = {ChartTests.Red, ChartTests.Blue, Color.Lime, Color.Orange}
+
+    Private Shared Function PieChart(ByVal style As STYLE2D3D) As CrossingCharts
+        Dim chart = ChartTests.NewChart(style)
+        chart.SeriesFromString = "10,20,30,40"
+        chart.ShowLegend = False
+        chart.ShowDataTable = False
+        chart.SeriesColor = SliceColours
+        Return chart
+    End Function
+
+    <Fact>
+    Public Sub PieSlicesWithSolidFillStylesReachImageAndSvg()
+        Dim chart = PieChart(STYLE2D3D.STYLE2D_PIE)
+        chart.SeriesFillStyle = SliceColours.Select(Function(c) CType(New SolidBrush(c), Brush)).ToArray()
+        Dim svg = chart.CreateSVG(False)
+        For Each c In SliceColours
+            Assert.True(ChartTests.PixelsNear(chart.Image, c) > 1000, c.ToString())
+            Assert.Contains("<path style=""fill-rule:evenodd;fill:rgb(" & c.R & "," & c.G & "," & c.B & ")", svg)
+        Next
+    End Sub
+
+    <Theory>
+    <InlineData(STYLE2D3D.STYLE3D_PIE)>
+    <InlineData(STYLE2D3D.STYLE2D_DOUGHNUT)>
+    Public Sub PieStylesDrawEverySliceIntoSvg(ByVal style As STYLE2D3D)
+        Dim svg = PieChart(style).CreateSVG(False)
+        ' Each slice is a path filled with its own gradient.
+        Assert.True(Regex.Matches(svg, "<path style=""fill-rule:\w+;fill:url\(#f\d+\)").Count >= 4)
+    End Sub
+
+    <Fact>
+    Public Sub CSharpCodeRebuildsTheChart()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_XY_DATETIME)
+        chart.Series = {New ArrayList From {New Object() {#1/5/2024#, 3.0}, New Object() {#1/25/2024#, 8.0}}}
+        chart.ShowLegend = False
+        chart.ShowSolidColors = True
+        chart.XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME
+        chart.XAxisScaleMinimumDateTime = #1/1/2024#
+        chart.XAxisScaleMaximumDateTime = #3/1/2024#
+        chart.RefreshChart()
+        Dim source = "using System; using System.Collections; using System.Collections.Generic; using System.Drawing; using CrossingChartsLibrary;" &
+            "public static class Generated { public static void Apply(CrossingCharts chart) {" & chart.Settings().GetCode(CODE_LANGUAGE.CSHARP) & "} }"
+        Dim options As New CompilerParameters({"System.dll", "System.Drawing.dll", "System.Windows.Forms.dll", GetType(CrossingCharts).Assembly.Location}) With {.GenerateInMemory = True}
+        Dim result = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(options, source)
+        Assert.Empty(result.Errors.Cast(Of CompilerError)().Where(Function(e) Not e.IsWarning).Select(Function(e) e.ToString()))
+
+        Dim copy = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        result.CompiledAssembly.GetType("Generated").GetMethod("Apply").Invoke(Nothing, {copy})
+        Using drawn As New MemoryStream(), rebuilt As New MemoryStream()
+            chart.Image.Save(drawn, ImageFormat.Png)
+            copy.Image.Save(rebuilt, ImageFormat.Png)
+            Assert.Equal(drawn.ToArray(), rebuilt.ToArray())
+        End Using
     End Sub
 
     <Fact>

@@ -114,6 +114,24 @@ Public Class RuleTests
         Assert.Equal("label", fromText("0.00"))
     End Sub
 
+    <Fact>
+    Public Sub DoughnutCaptionsGiveTheSliceShare()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_DOUGHNUT)
+        chart.SeriesFromString = "10,20,30,40"
+        chart.ValuesFormat = "0"
+        Dim shares = Regex.Matches(chart.CreateSVG(False), ">Item \d \((\d+)%\)<").Cast(Of Match)().Select(Function(m) CInt(m.Groups(1).Value))
+        Assert.Equal({10, 20, 30, 40}, shares)
+    End Sub
+
+    <Fact>
+    Public Sub ThreeDPieRingsTakeTheShareOfTheirOwnSeries()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_PIE)
+        chart.SeriesFromString = "10,30;1,1"
+        chart.ShowDataTable = False
+        Dim shares = Regex.Matches(chart.CreateSVG(False), ">Item \d \((\d+)%\)<").Cast(Of Match)().Select(Function(m) CInt(m.Groups(1).Value))
+        Assert.Equal({25, 75, 50, 50}, shares)
+    End Sub
+
     <Theory>
     <InlineData(0, 0.5, 1, 255, 0, 0)>
     <InlineData(120, 0.5, 1, 0, 255, 0)>

@@ -457,6 +457,8 @@ Namespace CrossingChartsLibrary
                     , CInt(r.Top + (m_sngSlantY / 2) - (m_sngSlantY * lngSerie / 2) + ((m_sngSlantX * lngSerie) / 2)) _
                     , CInt(r.Height - (m_sngSlantX * lngSerie)) _
                     , CInt(r.Height - m_sngSlantY - (m_intDepth * lngSerie)))
+                ' A ring with no room left is not drawn.
+                If rr.Width <= 0 Or rr.Height <= 0 Then Continue For
 
                 ' The lowest layer is painted first and layer 0, the top face, last, so the top
                 ' covers the side layers.
@@ -519,15 +521,15 @@ Namespace CrossingChartsLibrary
                         ' Side layers fade from the 3D colour. Only the top layer uses the main
                         ' ramp.
                         If intSlice > 0 Then
-                            _g.g.FillPie(New LinearGradientBrush(rr3D, color_two3D, color_two, LinearGradientMode.Vertical), rr3D, sngSweepAngleOld, -sngSweepAngle)
+                            _g.FillPie(New LinearGradientBrush(rr3D, color_two3D, color_two, LinearGradientMode.Vertical), rr3D, sngSweepAngleOld, -sngSweepAngle)
                         Else
-                            _g.g.FillPie(New LinearGradientBrush(rr3D, color_one, color_two, LinearGradientMode.Vertical), rr3D, sngSweepAngleOld, -sngSweepAngle)
+                            _g.FillPie(New LinearGradientBrush(rr3D, color_one, color_two, LinearGradientMode.Vertical), rr3D, sngSweepAngleOld, -sngSweepAngle)
                         End If
 
                         ' True only on the top layer, once per slice.
                         If intSlice <> m_intDepth AndAlso intSlice = 0 AndAlso (m_blnShowValues Or m_blnHotSpots) Then
                             If m_PieBorderStyle.Color <> Color.Transparent Then   'SB4
-                                _g.g.DrawPie(m_PieBorderStyle, rr3D, sngSweepAngleOld, -sngSweepAngle)  'SB4
+                                _g.DrawPie(m_PieBorderStyle, rr3D, sngSweepAngleOld, -sngSweepAngle)  'SB4
                             End If    'SB4
 
                             xTo = Cos(sngStartAngle * PI / 180) * (rr.Width / 2)
@@ -549,7 +551,7 @@ Namespace CrossingChartsLibrary
                                 strCaption = "Item " & (lngItem + 1)
                             End If
                             Dim dblPercent As Double
-                            dblPercent = (System.Math.Abs(v) / Me.m_dblSeriesRangeSumY(0)) * 100
+                            dblPercent = (System.Math.Abs(v) / Me.m_dblSeriesRangeSumY(lngSerie)) * 100
                             ' The "0" format prints a whole percent, for example 33.3 as "33".
                             strCaption = strCaption & " (" & dblPercent.ToString("0") & "%)"
                             Dim aValueC As ValueCaption = Nothing

@@ -305,7 +305,7 @@ Partial Public Class CrossingCharts
 					' back along the inner one. CloseFigure then seals the ring segment.
 					Path.AddArc(Center, intAngle + intSweep, -intSweep)
 					Path.CloseFigure()
-					_g.g.FillPath(New LinearGradientBrush(rectPieArea, clrShadowStart, clrShadowEnd, LinearGradientMode.Vertical), Path)
+					_g.FillPath(New LinearGradientBrush(rectPieArea, clrShadowStart, clrShadowEnd, LinearGradientMode.Vertical), Path)
 					
 					rectPieArea = Aspect
 					intAngle = intAngle + intSweep
@@ -348,8 +348,8 @@ Partial Public Class CrossingCharts
 					Center = New Rectangle(CInt(rectCalcPieArea.Left + rectCalcPieArea.Width / 2 - m_intHoleSize), CInt(rectCalcPieArea.Top + rectCalcPieArea.Height / 2 - m_intHoleSize), CInt(m_intHoleSize * 2), CInt(m_intHoleSize * 2))
 					Path.AddArc(Center, intAngle + intSweep, -intSweep)
 					Path.CloseFigure()
-					_g.g.FillPath(New LinearGradientBrush(rectCalcPieArea, clrColorStart, clrColorEnd, LinearGradientMode.Vertical), Path)
-					_g.g.DrawPath(New Pen(clrShadowStart), Path)
+					_g.FillPath(New LinearGradientBrush(rectCalcPieArea, clrColorStart, clrColorEnd, LinearGradientMode.Vertical), Path)
+					_g.DrawPath(New Pen(clrShadowStart), Path)
 					
 					
 					rectCalcPieArea = Aspect
@@ -360,7 +360,7 @@ Partial Public Class CrossingCharts
 						Else
 							ValueDisplay = "Item " & CStr(I + 1)
 						End If
-						ValueDisplay = ValueDisplay & " (" & intSweep.ToString(m_strValuesFormat) & "%)"
+						ValueDisplay = ValueDisplay & " (" & (intSweep * 100 / 360).ToString(m_strValuesFormat) & "%)"
 						dblLeft = Cos(intAngle * PI / 180) * (rectCalcPieArea.Width / 2)
 						intCos = CInt(Cos((intAngle + intSweep) * PI / 180) * (rectCalcPieArea.Width / 2))
 						intCos = CInt(Abs(Math.Max(intCos, dblLeft) - Math.Min(intCos, dblLeft)))

@@ -25,7 +25,9 @@ Namespace CrossingChartsLibrary
     ' -----------------------------------------------------------------------------------
 
     Private Function m_WriteDateTime(d As DateTime) As String
-      ' Writes a VB date literal in month/day/year order; the time of day is dropped.
+      ' Writes a VB date literal in month/day/year order, or for C# a DateTime of year, month and
+      ' day; the time of day is dropped.
+      If lang = CODE_LANGUAGE.CSHARP Then Return "new DateTime(" & d.Year & ", " & d.Month & ", " & d.Day & ")"
       Return "#" & d.Month & "/" & d.Day & "/" & d.Year & "#"
     End Function
 
@@ -186,10 +188,10 @@ Namespace CrossingChartsLibrary
             If DirectCast(obj, Boolean) Then
               ' Stored as -1/0; the reader treats only "-1" as True.
               s &= " value=""-1"""
-              code &= "True"
+              code &= IIf(lang = CODE_LANGUAGE.VBNET, "True", "true")
             Else
               s &= " value=""0"""
-              code &= "False"
+              code &= IIf(lang = CODE_LANGUAGE.VBNET, "False", "false")
             End If
           Case "Size"
             Dim sz = DirectCast(obj, Size)
@@ -203,7 +205,7 @@ Namespace CrossingChartsLibrary
             Dim b As Bitmap = obj, m = New IO.MemoryStream
             b.Save(m, System.Drawing.Imaging.ImageFormat.Png)
             s &= " type=""" & type.Name & """ src=""" + Convert.ToBase64String(m.GetBuffer()) & """"
-            code &= newKW & " Bitmap() ' TODO: add code to load bitmap content"
+            code &= newKW & IIf(lang = CODE_LANGUAGE.VBNET, " Bitmap() ' TODO: add code to load bitmap content", " Bitmap() /* TODO: add code to load bitmap content */")
           Case "DateTime"
             Dim v As DateTime = obj
             ' Twelve digits with a two-digit year. Milliseconds are lost, and the reader recovers
