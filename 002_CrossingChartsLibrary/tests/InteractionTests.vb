@@ -139,6 +139,28 @@ Public Class InteractionTests
     End Sub
 
     <Fact>
+    Public Sub ZoomStartsFromTheDataAfterRestoreOrWhenSwitchedOnLate()
+        Dim chart As New TestChart(STYLE2D3D.STYLE2D_XY)
+        chart.Series = {New ArrayList From {New Double() {0, 0}, New Double() {100, 50}}}
+        Dim axis As Double() = Nothing
+        AddHandler chart.AfterPaint, Sub(g) axis = {chart.XAxisScaleMinimumCalculated, chart.XAxisScaleMaximumCalculated}
+        chart.RefreshChart()
+        chart.ZoomEnabled = True
+        Dim zoomIn = Sub()
+                         chart.Wheel(New Point(300, 200), 120)
+                         For i = 1 To 40
+                             Application.DoEvents()
+                             Threading.Thread.Sleep(10)
+                         Next
+                         Assert.InRange(axis(1) - axis(0), 10, 99)
+                         Assert.True(axis(0) >= 0 AndAlso axis(1) <= 100, String.Join("..", axis))
+                     End Sub
+        zoomIn()
+        chart.ZoomRestore()
+        zoomIn()
+    End Sub
+
+    <Fact>
     Public Sub DraggingOutsideItemsRotatesA3dChart()
         Dim chart = XyzChart()
         Dim angle = chart.YAxisAngle

@@ -39,9 +39,34 @@ Public Class RuleTests
         Assert.Equal({2.0, 12.0, -3.0, 9.0, 1.0, 7.0}, {xyz.XAxisScaleMinimumCalculated, xyz.XAxisScaleMaximumCalculated, xyz.YAxisScaleMinimumCalculated, xyz.YAxisScaleMaximumCalculated, xyz.ZAxisScaleMinimumCalculated, xyz.ZAxisScaleMaximumCalculated})
         ' The third axis has one division a series, at the series' own z.
         xyz.ZAxisScaleMode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS
+        xyz.RefreshChart()
+        Assert.Equal({1.0, 7.0}, {xyz.ZAxisScaleMinimumCalculated, xyz.ZAxisScaleMaximumCalculated})
         xyz.ZAxisValues = {0, 10}
         xyz.RefreshChart()
         Assert.Equal({0.0, 10.0}, {xyz.ZAxisScaleMinimumCalculated, xyz.ZAxisScaleMaximumCalculated})
+    End Sub
+
+    <Fact>
+    Public Sub BubblesAreSizedByTheirMagnitude()
+        Dim widths = Function(sizes As Double())
+                         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BUBBLE)
+                         chart.Series = {New ArrayList(sizes.Select(Function(z, i) New Double() {i, i, z}).ToArray())}
+                         Return Regex.Matches(chart.CreateSVG(False), "<ellipse fill=""url\(#f\d+\)"" cx=""\d+"" cy=""\d+"" rx=""(\d+)""").Cast(Of Match)().Select(Function(m) 2 * CInt(m.Groups(1).Value)).ToList()
+                     End Function
+        Assert.InRange(widths({100, 105, 110}).Max(), 99, 100)
+        Dim small = widths({4, 10, 20})
+        Assert.InRange(small.Max(), 99, 100)
+        Assert.Contains(50, small)
+    End Sub
+
+    <Fact>
+    Public Sub MinimumZeroScaleKeepsEveryValue()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        chart.SeriesFromString = "50,150,250,120"
+        chart.YAxisScaleMode = SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO
+        chart.RefreshChart()
+        Assert.Equal(0.0, chart.YAxisScaleMinimumCalculated)
+        Assert.Equal(250.0, chart.YAxisScaleMaximumCalculated)
     End Sub
 
     <Fact>
@@ -91,6 +116,13 @@ Public Class RuleTests
         Dim dates = AxisDates(chart)
         Assert.Equal(#2/1/2024#, dates.Min())
         Assert.Equal(#3/2/2024#, dates.Max())
+
+        chart.XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME
+        chart.XAxisScaleMinimumDateTime = #1/1/2024#
+        chart.XAxisScaleMaximumDateTime = #4/1/2024#
+        dates = AxisDates(chart)
+        Assert.Equal(#1/1/2024#, dates.Min())
+        Assert.Equal(#4/1/2024#, dates.Max())
     End Sub
 
     <Fact>

@@ -401,6 +401,9 @@ Partial Public Class CrossingCharts
         If m_lngStyle = STYLE2D3D.STYLE2D_BUBBLE Then
             m_SeriesElementExtents(2, m_dblSeriesMinZ, m_dblSeriesMaxZ)
             m_ApplyScaleMode(SCALEMODE.SCALEMODE_AUTOMATIC, m_dblSeriesMinZ, m_dblSeriesMaxZ, Nothing, m_dblSeriesMinZ, m_dblSeriesMaxZ, m_dblSeriesRangeZ, m_dblSeriesMiddleZ)
+            ' Sizes are magnitudes measured from 0: the largest of them spans the range.
+            m_dblSeriesRangeZ = Math.Max(Abs(m_dblSeriesMinZ), Abs(m_dblSeriesMaxZ))
+            If m_dblSeriesRangeZ = 0 Then m_dblSeriesRangeZ = 1
         End If
     End Sub
 
@@ -469,8 +472,8 @@ Partial Public Class CrossingCharts
 
     ''' <summary>
     ''' X axis dates: element 0 of each item, or for Gantt every start and end of its triples
-    ''' {start, end, progress}. A fixed date-time scale, or an applied zoom, takes the scale
-    ''' bounds instead. The span is never zero: an empty one becomes one day.
+    ''' {start, end, progress}. A fixed date-time scale, or an applied zoom (not for Gantt),
+    ''' takes the scale bounds instead. The span is never zero: an empty one becomes one day.
     ''' </summary>
     Private Sub m_SeriesDateExtents()
         Dim blnGantt As Boolean = (m_lngStyle = STYLE2D3D.STYLE2D_GANTT)
@@ -488,7 +491,7 @@ Partial Public Class CrossingCharts
                 End If
             Next
         Next
-        If (m_XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME Or m_ZoomApplied()) And Not blnGantt Then
+        If m_XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME Or (m_ZoomApplied() And Not blnGantt) Then
             m_XAxisMinDateTime = m_XAxisScaleMinimumDateTime
             m_XAxisMaxDateTime = m_XAxisScaleMaximumDateTime
         End If
@@ -501,8 +504,8 @@ Partial Public Class CrossingCharts
     ''' <summary>
     ''' The scale-mode rules of m_DoCalc for one axis, given its measured extents: a fixed scale,
     ''' or an applied zoom, takes the scale bounds; minimum zero sets the minimum to 0; custom
-    ''' intervals widen the extents to every interval value. A range of 0 becomes 1, and the
-    ''' middle is where the axes cross: 0 when both bounds share a sign, else |min|.
+    ''' intervals widen the extents to every interval value there is. A range of 0 becomes 1, and
+    ''' the middle is where the axes cross: 0 when both bounds share a sign, else |min|.
     ''' </summary>
     Private Sub m_ApplyScaleMode(ByVal mode As SCALEMODE, ByVal scaleMinimum As Double, ByVal scaleMaximum As Double, ByVal intervals() As Double, ByRef min As Double, ByRef max As Double, ByRef range As Double, ByRef middle As Double)
         If mode = SCALEMODE.SCALEMODE_FIXED Or m_ZoomApplied() Then
@@ -510,7 +513,7 @@ Partial Public Class CrossingCharts
             max = scaleMaximum
         ElseIf mode = SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO Then
             min = 0
-        ElseIf mode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
+        ElseIf mode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS AndAlso intervals IsNot Nothing AndAlso intervals.Length > 0 Then
             min = Math.Min(min, MinArray(intervals))
             max = Math.Max(max, MaxArray(intervals))
         End If

@@ -106,10 +106,6 @@ Partial Public Class CrossingCharts
                                     If dblValue > m_YAxisScaleMaximum Then
                                         dblValue = m_YAxisScaleMaximum
                                     End If
-                                Case SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO
-                                    If dblValue > m_YAxisScaleMaximum Then
-                                        dblValue = m_YAxisScaleMaximum
-                                    End If
                             End Select
 
                             If dblValue > m_dblSeriesMaxY Then m_dblSeriesMaxY = dblValue

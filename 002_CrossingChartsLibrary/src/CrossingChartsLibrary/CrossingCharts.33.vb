@@ -387,6 +387,7 @@ Partial Public Class CrossingCharts : Inherits UserControl : Implements ICloneab
             m_ZoomEnabled = Value
             If Value Then
                 ValidateParameters()
+                ValidateZoomScaleParameters()
                 AddHandler timerZoom.Tick, AddressOf TimerEventProcessor
                 ' The timer fires every 10 ms. Disabling zoom only stops it.
                 timerZoom.Interval = 10
@@ -555,7 +556,8 @@ Partial Public Class CrossingCharts : Inherits UserControl : Implements ICloneab
         ZAxisScaleMaximum = m_ZoomZAxisScaleMaxOriginal
         ZAxisScaleMinimum = m_ZoomZAxisScaleMinOriginal
 
-
+        ' The next zoom starts from the data's extents again.
+        ValidateZoomScaleParameters()
         m_RefreshGraph(True)
 
     End Sub
