@@ -75,6 +75,17 @@ Public Class FeatureTests
         Assert.Equal(5.0, trend.y2, 9)
     End Sub
 
+    <Fact>
+    Public Sub CalculationLineTakesSeriesOfUnequalLength()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_XY)
+        chart.Series = {New ArrayList(Enumerable.Range(0, 5).Select(Function(x) New Double() {x, 2 * x}).ToArray()), New ArrayList(Enumerable.Range(0, 3).Select(Function(x) New Double() {x, x}).ToArray())}
+        chart.SeriesColor = {Color.Gray, Color.Gray}
+        chart.CalculationLineStyle = New Pen(ChartTests.Red, 3)
+        chart.Calculation = CALCULATION.CALCULATION_AVERAGE
+        chart.RefreshChart()
+        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 100)
+    End Sub
+
     Private Shared Function ScatterChart() As CrossingCharts
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SCATTER)
         chart.ShowValues = False
@@ -96,6 +107,31 @@ Public Class FeatureTests
         marker.visible = False
         chart.RefreshChart()
         Assert.Equal(0, ChartTests.PixelsNear(chart.Image, ChartTests.Red))
+    End Sub
+
+    <Fact>
+    Public Sub MarkersTellTheHostWhenThePointerEntersAndLeavesThem()
+        Dim chart As New TestChart(STYLE2D3D.STYLE3D_XYZ_SCATTER)
+        chart.ShowValues = False
+        chart.Series = {New ArrayList From {New Double() {0, 0, 0}, New Double() {10, 10, 10}}}
+        chart.SeriesColor = {Color.Gray}
+        Dim markers = chart.AdditionalMarkersManager
+        markers.SetMarker(0, 0, 0, 0, STYLEPOINT.STYLEPOINT_CIRCLE, Color.Black, 12, True)
+        markers.SetMarker(1, 0, 1, STYLEPOINT.STYLEPOINT_CIRCLE, Color.Black, 12, True)
+        chart.RefreshChart()
+        Dim events As New List(Of String)
+        AddHandler markers.OnMouseEnterAdditionalMarker, Sub(ByRef m, g)
+                                                              events.Add("enter " & markers.AdditionalMarkers.IndexOf(m))
+                                                              g.FillRectangle(New SolidBrush(ChartTests.Red), New Rectangle(5, 5, 20, 20))
+                                                          End Sub
+        AddHandler markers.OnMouseExitAdditionalMarker, Sub(ByRef m, g) events.Add("exit " & markers.AdditionalMarkers.IndexOf(m))
+        Dim one = markers.AdditionalMarkers(1).screenPosition
+        chart.MouseAt(one)
+        chart.MouseAt(one + New Size(3, 3))
+        chart.MouseAt(New Point(300, 5))
+        chart.MouseAt(markers.AdditionalMarkers(0).screenPosition)
+        Assert.Equal({"enter 1", "exit 1", "enter 0"}, events)
+        Assert.Equal(ChartTests.Red.ToArgb(), chart.Image.GetPixel(10, 10).ToArgb())
     End Sub
 
     <Fact>

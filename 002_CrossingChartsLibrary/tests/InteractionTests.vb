@@ -94,6 +94,22 @@ Public Class InteractionTests
     End Sub
 
     <Fact>
+    Public Sub ItemsLockedBeforeTheChartIsShownStayLocked()
+        Dim host As New Form With {.ClientSize = New Size(600, 400), .ShowInTaskbar = False}
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        host.Controls.Add(chart)
+        chart.SeriesFromString = "10,20,30"
+        chart.RefreshChart()
+        chart.ItemLockedSet(0, 1, True)
+        chart.SelectionAddItem(0, 0)
+        chart.SelectionAddItem(0, 1)
+        chart.SelectionOpAdd(0, 5)
+        Assert.Equal({15.0, 20.0, 30.0}, chart.Series(0).Cast(Of Double)())
+        host.Show()
+        Assert.True(chart.ItemIsLocked(0, 1))
+    End Sub
+
+    <Fact>
     Public Sub DraggingAnItemMovesItsValueAndRaisesTheDragEvents()
         Dim chart = XyzChart()
         Dim events As New List(Of String)

@@ -149,6 +149,31 @@ Namespace CrossingChartsLibrary
             m_DrawAdditionalMarkers()
         End Sub
 
+        ''' <summary>
+        ''' The visible marker under the pointer at the last mouse move, Nothing when there was none.
+        ''' </summary>
+        Private mouseOverMarker As AdditionalMarker
+
+        ''' <summary>
+        ''' Called on each mouse move of the chart. A visible marker is under the pointer within half
+        ''' its size of its screen position. Leaving a marker raises OnMouseExitAdditionalMarker and
+        ''' coming onto one raises OnMouseEnterAdditionalMarker, once each, with the chart's graphics.
+        ''' </summary>
+        Friend Sub MouseMoveTest(ByVal x As Integer, ByVal y As Integer)
+            Dim hit As AdditionalMarker = Nothing
+            If m_arrAdditionalMarkers IsNot Nothing Then
+                For Each m As AdditionalMarker In m_arrAdditionalMarkers
+                    Dim dx As Single = m.screenPosition.X - x, dy As Single = m.screenPosition.Y - y
+                    If m.visible AndAlso dx * dx + dy * dy <= m.size * m.size / 4 Then hit = m : Exit For
+                Next
+            End If
+            If hit Is mouseOverMarker Then Exit Sub
+            If mouseOverMarker IsNot Nothing Then RaiseEvent OnMouseExitAdditionalMarker(mouseOverMarker, chart._g)
+            mouseOverMarker = hit
+            If hit IsNot Nothing Then RaiseEvent OnMouseEnterAdditionalMarker(hit, chart._g)
+            chart.Invalidate()
+        End Sub
+
         Private Sub ClearBufferBitmap()
             If (Not bufferBitmap Is Nothing) Then
                 bufferBitmap.Dispose()

@@ -406,7 +406,7 @@ Partial Public Class CrossingCharts
                         dblSumElement = Double.MinValue
                         If IsArray(m_arrSeries(0).Item(i - 1)) Then
                             For j = 1 To numValues
-                                If m_arrSeries(j - 1).Count >= j AndAlso Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
                                     If dblSumElement = Double.MinValue Then
                                         dblSumElement = 0
                                     End If

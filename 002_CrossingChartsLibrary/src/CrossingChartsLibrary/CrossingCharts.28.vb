@@ -474,12 +474,6 @@ Partial Public Class CrossingCharts
 #End Region
 #Region "Chart type"
 
-    Private Sub CrossingCharts_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Created on Load rather than in the constructor, so it exists only once the control has
-        ' loaded.
-        m_ItemsLocked = New Dictionary(Of Integer, Boolean)
-    End Sub
-
 #End Region
 #Region "Rotation and misc setting"
 

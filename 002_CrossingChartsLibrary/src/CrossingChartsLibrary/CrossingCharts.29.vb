@@ -197,6 +197,7 @@ Partial Public Class CrossingCharts
                 ElseIf event2dItemDrag Then
                     m_blnHasDragged = True : Application.DoEvents() : SelectionRefresh()
                 End If
+                AdditionalMarkersManager.MouseMoveTest(e.X, e.Y)
             Catch ex As Exception
             End Try
             al = False

@@ -224,7 +224,7 @@ Partial Public Class CrossingCharts
     Private al As Boolean
     Friend blnRefreshTraceLine As Boolean
 
-    Private m_ItemsLocked As Dictionary(Of Integer, Boolean)
+    Private m_ItemsLocked As New Dictionary(Of Integer, Boolean)
 
     ''' <summary>
     ''' This returns False on failure. Because SetLastError is True, Marshal.GetLastWin32Error gives
