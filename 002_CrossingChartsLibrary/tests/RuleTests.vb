@@ -96,13 +96,16 @@ Public Class RuleTests
         Assert.Equal(#1/5/2024#, dates.Min())
         Assert.Equal(#1/25/2024#, dates.Max())
         Assert.Equal({1.0, 8.0}, {chart.YAxisScaleMinimumCalculated, chart.YAxisScaleMaximumCalculated})
+        FixedDatesBoundTheAxis(chart)
+    End Sub
 
+    Private Shared Sub FixedDatesBoundTheAxis(ByVal chart As CrossingCharts)
         chart.XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME
         chart.XAxisScaleMinimumDateTime = #1/1/2024#
-        chart.XAxisScaleMaximumDateTime = #3/1/2024#
-        dates = AxisDates(chart)
+        chart.XAxisScaleMaximumDateTime = #4/1/2024#
+        Dim dates = AxisDates(chart)
         Assert.Equal(#1/1/2024#, dates.Min())
-        Assert.Equal(#3/1/2024#, dates.Max())
+        Assert.Equal(#4/1/2024#, dates.Max())
     End Sub
 
     <Fact>
@@ -116,13 +119,7 @@ Public Class RuleTests
         Dim dates = AxisDates(chart)
         Assert.Equal(#2/1/2024#, dates.Min())
         Assert.Equal(#3/2/2024#, dates.Max())
-
-        chart.XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME
-        chart.XAxisScaleMinimumDateTime = #1/1/2024#
-        chart.XAxisScaleMaximumDateTime = #4/1/2024#
-        dates = AxisDates(chart)
-        Assert.Equal(#1/1/2024#, dates.Min())
-        Assert.Equal(#4/1/2024#, dates.Max())
+        FixedDatesBoundTheAxis(chart)
     End Sub
 
     <Fact>
