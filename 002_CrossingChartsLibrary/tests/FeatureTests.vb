@@ -1,3 +1,5 @@
+Imports System.Text.RegularExpressions
+
 ''' <summary>Triangulated surfaces, calculation lines, additional markers and their trace line.</summary>
 Public Class FeatureTests
     <Fact>
@@ -76,14 +78,37 @@ Public Class FeatureTests
     End Sub
 
     <Fact>
-    Public Sub CalculationLineTakesSeriesOfUnequalLength()
-        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_XY)
-        chart.Series = {New ArrayList(Enumerable.Range(0, 5).Select(Function(x) New Double() {x, 2 * x}).ToArray()), New ArrayList(Enumerable.Range(0, 3).Select(Function(x) New Double() {x, x}).ToArray())}
-        chart.SeriesColor = {Color.Gray, Color.Gray}
+    Public Sub CalculationLinesTakeSeriesOfUnequalLength()
+        ' Series 1 is two values short; every calculation style is drawn over series 0's items.
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+        chart.SeriesFromString = "2,4,3,7,9;4,6,5"
+        chart.ShowValues = False
         chart.CalculationLineStyle = New Pen(ChartTests.Red, 3)
-        chart.Calculation = CALCULATION.CALCULATION_AVERAGE
-        chart.RefreshChart()
-        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 100)
+        Dim lines = Function(calculationStyle As CALCULATION)
+                        chart.Calculation = calculationStyle
+                        chart.RefreshChart()
+                        Assert.True(ChartTests.PixelsNear(chart.Image, ChartTests.Red) > 100, calculationStyle.ToString())
+                        Return Regex.Matches(chart.CreateSVG(False), "<line x1=""\d+"" y1=""(\d+)"" x2=""\d+"" y2=""(\d+)"" style=""stroke:rgb\(200,30,40\)").Cast(Of Match)().Select(Function(m) {CInt(m.Groups(1).Value), CInt(m.Groups(2).Value)}).ToList()
+                    End Function
+        For Each calculationStyle In {CALCULATION.CALCULATION_AVERAGE_SPLINE, CALCULATION.CALCULATION_PARETO, CALCULATION.CALCULATION_TOP_SPLINE}
+            lines(calculationStyle)
+        Next
+        ' Series by series, the bar tops of 4, 7, 9 and 5 give the heights the lines must reach.
+        Dim tops = Regex.Matches(chart.CreateSVG(False), "<rect x=""\d+"" y=""(\d+)"" width=""\d+"" height=""\d+"" style=""fill:none;stroke-width:1;stroke:rgb\(0,0,0\)""").Cast(Of Match)().Select(Function(m) CInt(m.Groups(1).Value)).ToList()
+        Dim top = lines(CALCULATION.CALCULATION_TOP_LINE)
+        Assert.InRange(top(3)(0), tops(3) - 1, tops(3) + 1)
+        Assert.InRange(top(3)(1), tops(4) - 1, tops(4) + 1)
+        Dim average = lines(CALCULATION.CALCULATION_AVERAGE)
+        Assert.InRange(average.Last()(1), (tops(1) + tops(7)) \ 2 - 1, (tops(1) + tops(7)) \ 2 + 1)
+
+        chart.Style = STYLE2D3D.STYLE2D_XY
+        chart.Series = {New ArrayList From {New Double() {1, 2}, New Double() {2, 4}, New Double() {3, 3}, New Double() {4, 7}, New Double() {5, 9}}, New ArrayList From {New Double() {1, 4}, New Double() {2, 6}, New Double() {3, 5}}}
+        chart.SeriesColor = {Color.Gray, Color.Gray}
+        lines(CALCULATION.CALCULATION_AVERAGE)
+        For Each calculationStyle In {CALCULATION.CALCULATION_PARETO, CALCULATION.CALCULATION_TOP_LINE, CALCULATION.CALCULATION_TOP_SPLINE}
+            chart.Calculation = calculationStyle
+            chart.RefreshChart()
+        Next
     End Sub
 
     Private Shared Function ScatterChart() As CrossingCharts

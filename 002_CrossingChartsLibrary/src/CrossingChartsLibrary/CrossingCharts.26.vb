@@ -415,7 +415,7 @@ Partial Public Class CrossingCharts
                             Next
                         Else
                             For j = 1 To numValues
-                                If Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
                                     If dblSumElement = Double.MinValue Then dblSumElement = 0
                                     dblSumElement = dblSumElement + m_arrSeries(j - 1).Item(i - 1)
                                 End If
@@ -463,7 +463,7 @@ Partial Public Class CrossingCharts
                         dblSumElement = Double.MinValue
                         If IsArray(m_arrSeries(0).Item(i - 1)) Then
                             For j = 1 To numValues
-                                If Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
                                     If dblSumElement = Double.MinValue Then
                                         dblSumElement = 0
                                     End If
@@ -472,7 +472,7 @@ Partial Public Class CrossingCharts
                             Next
                         Else
                             For j = 1 To numValues
-                                If Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
                                     If dblSumElement = Double.MinValue Then
                                         dblSumElement = 0
                                     End If
@@ -511,7 +511,7 @@ Partial Public Class CrossingCharts
                         maxValue = Double.MinValue
                         If IsArray(m_arrSeries(0).Item(i - 1)) Then
                             For j = 1 To numValues
-                                If Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))) Is Nothing Then
                                     ' j = 1 makes the first series set the starting value even if
                                     ' it is smaller than the Double.MinValue placeholder.
                                     If (j = 1) Or (System.Math.Abs(maxValue) < System.Math.Abs(m_arrSeries(j - 1).Item(i - 1)(UBound(m_arrSeries(j - 1).Item(i - 1))))) Then
@@ -521,7 +521,7 @@ Partial Public Class CrossingCharts
                             Next
                         Else
                             For j = 1 To numValues
-                                If Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
+                                If m_arrSeries(j - 1).Count >= i AndAlso Not m_arrSeries(j - 1).Item(i - 1) Is Nothing Then
                                     If (j = 1) Or (System.Math.Abs(maxValue) < System.Math.Abs(m_arrSeries(j - 1).Item(i - 1))) Then
                                         maxValue = m_arrSeries(j - 1).Item(i - 1)
                                     End If
