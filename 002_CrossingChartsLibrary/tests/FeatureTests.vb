@@ -50,6 +50,9 @@ Public Class FeatureTests
                        Next
                        If style = STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE Then factory.GenerateMesh()
                        factory.ApplyTo(chart)
+                       ' Edges and data-table swatches take the series colours, random unless set.
+                       chart.SeriesColor = factory.Series.Select(Function(serie) Color.Gray).ToArray()
+                       chart.RefreshChart()
                        Return ChartTests.PixelsNear(chart.Image, ChartTests.Red)
                    End Function
         Dim lifted = area(1)
@@ -82,6 +85,7 @@ Public Class FeatureTests
         ' Series 1 is two values short; every calculation style is drawn over series 0's items.
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
         chart.SeriesFromString = "2,4,3,7,9;4,6,5"
+        chart.SeriesColor = {Color.Gray, Color.Gray}
         chart.ShowValues = False
         chart.CalculationLineStyle = New Pen(ChartTests.Red, 3)
         Dim lines = Function(calculationStyle As CALCULATION)
@@ -103,7 +107,6 @@ Public Class FeatureTests
 
         chart.Style = STYLE2D3D.STYLE2D_XY
         chart.Series = {New ArrayList From {New Double() {1, 2}, New Double() {2, 4}, New Double() {3, 3}, New Double() {4, 7}, New Double() {5, 9}}, New ArrayList From {New Double() {1, 4}, New Double() {2, 6}, New Double() {3, 5}}}
-        chart.SeriesColor = {Color.Gray, Color.Gray}
         lines(CALCULATION.CALCULATION_AVERAGE)
         For Each calculationStyle In {CALCULATION.CALCULATION_PARETO, CALCULATION.CALCULATION_TOP_LINE, CALCULATION.CALCULATION_TOP_SPLINE}
             chart.Calculation = calculationStyle
