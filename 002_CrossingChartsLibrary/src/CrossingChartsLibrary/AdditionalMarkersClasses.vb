@@ -250,7 +250,7 @@ Namespace CrossingChartsLibrary
                 isGettingBufferedImage = True
                 chart.RefreshChart()
                 isGettingBufferedImage = False
-                bufferBitmap = chart.Image
+                bufferBitmap = CType(chart.Image.Clone, Bitmap)
             Else
                 chart._g.g.DrawImageUnscaled(bufferBitmap, 0, 0)
             End If
@@ -358,6 +358,7 @@ Namespace CrossingChartsLibrary
 
             Next
 
+            pen.Dispose()
             chart.blnRefreshTraceLine = anyVisiblePointFound
 
         End Sub
