@@ -56,8 +56,9 @@ Friend Class Area3dRenderer
             path1.AddLine(points(2).X + dx, points(2).Y - dy, points(2).X, points(2).Y)
             path1.CloseFigure()
 
-            g.FillPath(New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical),
-                    path1)
+            Using brush As New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical)
+                g.FillPath(brush, path1)
+            End Using
 
             '' define path 2
             path2.StartFigure()
@@ -68,14 +69,16 @@ Friend Class Area3dRenderer
             path2.CloseFigure()
 
 
-            g.FillPath(New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical),
-                    path2)
+            Using brush As New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical)
+                g.FillPath(brush, path2)
+            End Using
 
 
             ' The front face is filled last so it covers the side faces. It keeps the original
             ' colours and their alpha.
-            g.FillPolygon(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical),
-                      points)
+            Using brush As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                g.FillPolygon(brush, points)
+            End Using
 
             ' The whole top face is outlined when it slopes downward or is flatter than it is
             ' steep; otherwise only its front edge is drawn.
@@ -95,8 +98,9 @@ Friend Class Area3dRenderer
             path1.AddLine(points(2).X + dx, points(2).Y - dy, points(2).X, points(2).Y)
             path1.CloseFigure()
 
-            g.FillPath(New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical),
-                    path1)
+            Using brush As New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical)
+                g.FillPath(brush, path1)
+            End Using
 
             '' define path 2
             path2.StartFigure()
@@ -106,8 +110,9 @@ Friend Class Area3dRenderer
             path2.CloseFigure()
 
 
-            g.FillPath(New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical),
-                    path2)
+            Using brush As New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical)
+                g.FillPath(brush, path2)
+            End Using
 
 
             '' define path both
@@ -118,12 +123,14 @@ Friend Class Area3dRenderer
             pathboth.AddLine(points(2).X + dx, points(3).Y - dy, points(3).X, points(3).Y)
             pathboth.CloseFigure()
 
-            g.FillPath(New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical),
-                    pathboth)
+            Using brush As New LinearGradientBrush(rColor, c1a, c2a, LinearGradientMode.Vertical)
+                g.FillPath(brush, pathboth)
+            End Using
 
 
-            g.FillPolygon(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical),
-                      points)
+            Using brush As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                g.FillPolygon(brush, points)
+            End Using
 
 
         End If
@@ -135,6 +142,11 @@ Friend Class Area3dRenderer
         ElseIf blnUltimo Then
             g.DrawLine(outlinePen, points(2).X, points(2).Y, points(3).X, points(3).Y)
         End If
+
+        outlinePen.Dispose()
+        path1.Dispose()
+        path2.Dispose()
+        pathboth.Dispose()
     End Sub
 End Class
 End Namespace
