@@ -85,6 +85,18 @@ Public Class ChartTests
     End Sub
 
     <Fact>
+    Public Sub RadarScaleLabelsRunFromTheMinimumToTheMaximum()
+        Dim chart = NewChart(STYLE2D3D.STYLE2D_RADAR)
+        chart.SeriesFromString = "30,40,50"
+        chart.YAxisScaleMode = SCALEMODE.SCALEMODE_FIXED
+        chart.YAxisScaleMinimum = 20
+        chart.YAxisScaleMaximum = 60
+        Dim svg = chart.CreateSVG(False)
+        Assert.Matches(">20[.,]00<", svg)
+        Assert.Matches(">60[.,]00<", svg)
+    End Sub
+
+    <Fact>
     Public Sub ThreeDPieLeavesOutTheRingsWithNoRoom()
         ' The data table and each series' depth leave no height to some rings, or to all.
         For Each size In {New Integer() {400, 55, 3}, New Integer() {300, 30, 3}, New Integer() {200, 30, 1}, New Integer() {400, 40, 3}}

@@ -96,9 +96,11 @@ Partial Public Class CrossingCharts
                 clrEndShadow, _
                 clrStartShadow, _
                 True)
-            _g.FillPolygon( _
-                New System.Drawing.SolidBrush(clrEndShadow), _
-                ptShadow)
+            Using brShadow As New System.Drawing.SolidBrush(clrEndShadow)
+                _g.FillPolygon( _
+                    brShadow, _
+                    ptShadow)
+            End Using
         End If
 
         intBand = 0
@@ -106,7 +108,7 @@ Partial Public Class CrossingCharts
         ' the larger one and only a band of each stays visible. With rMax 100 and four dividers
         ' the rings are 100, 75, 50 and 25. intBand is 1 for the outer ring, so it takes the
         ' secondary color.
-        For currentRadius = rMax To rStepSize Step -rStepSize
+        For currentRadius = rMax To rStepSize / 2 Step -rStepSize
             For i = 0 To CInt(m_lngNumX)
                 angle _
                     = i * 2 _
@@ -136,7 +138,7 @@ Partial Public Class CrossingCharts
             End If
         Next
 
-        For currentRadius = rStepSize To rMax Step rStepSize
+        For currentRadius = rStepSize To rMax + rStepSize / 2 Step rStepSize
             For i = 0 To CInt(m_lngNumX)
                 angle _
                     = i * 2 _
@@ -161,7 +163,7 @@ Partial Public Class CrossingCharts
                 dyPrev = dy
 
                 ' Spokes from the center are drawn only once, on the outermost ring.
-                If currentRadius = rMax Then _
+                If currentRadius > rMax - rStepSize / 2 Then _
                     _g.DrawLine( _
                         m_GridLineStyle, _
                         CSng(cx), _
@@ -258,7 +260,7 @@ Partial Public Class CrossingCharts
             = CInt(_g.MeasureString("0", m_YAxisValuesFont).Height / 2)
 
         Dim currentValue As Double
-        For currentValue = 0 To rMax Step rStepSize
+        For currentValue = 0 To rMax + rStepSize / 2 Step rStepSize
 
             ' This is the angle for item 0, so dy = cy - currentValue and the scale labels run up
             ' the vertical spoke.
@@ -271,9 +273,10 @@ Partial Public Class CrossingCharts
             dy = _
                 cy + currentValue * _
                 Math.Sin(angle)
-            ' With rMax 100, a step of 25 and a range of 80, the labels read 0, 20, 40, 60 and 80.
+            ' With rMax 100, a step of 25, a minimum of 0 and a range of 80, the labels read 0, 20,
+            ' 40, 60 and 80.
             ' The loop starts at 0, so the center gets a label too.
-            Dim value = currentValue / rMax * m_dblSeriesRangeY
+            Dim value = currentValue / rMax * m_dblSeriesRangeY + m_dblSeriesMinY
             If m_YAxisLocation = STYLEYAXISLOCATION.STYLEYAXISLOCATION_LEFT Then
                 ' Far alignment at cx - 5 makes the text end 5 px left of the spoke. The other
                 ' branch draws without sf, so there the text starts 5 px right of it.
@@ -502,6 +505,7 @@ Partial Public Class CrossingCharts
                 _g.ResetTransform()
             Next
         End If
+        pn.Dispose()
 
         sf.Alignment = StringAlignment.Center
 
@@ -813,6 +817,8 @@ Partial Public Class CrossingCharts
                     j += 1
                     y0 = y0 + dy
                 Catch e As Exception
+                    j += 1
+                    y0 = y0 + dy
                 End Try
             Loop
         Next
@@ -839,7 +845,7 @@ Partial Public Class CrossingCharts
         Dim heightY0 As Integer
         heightY0 = _g.MeasureString("0", m_ValuesFont).Height
 
-        If m_lngNumX > 1 Then deltaY = r.Height / m_lngNumX
+        If m_lngNumX > 0 Then deltaY = r.Height / m_lngNumX
         _x0 _
             = CLng( _
                   r.Left + m_dblSeriesMiddleY _
@@ -919,6 +925,7 @@ Partial Public Class CrossingCharts
                     End If
                     i = i + 1
                 Catch e As Exception
+                    i = i + 1
                 End Try
             Loop
         Next
