@@ -76,13 +76,17 @@ Partial Public Class CrossingCharts
                         colorBackground = m_WallsBackColorSecondary
                     End If
                     If m_WallsBackStyle = STYLEWALLBACKGROUND.STYLEWALLBACKGROUND_BANDS Then
-                        _g.FillRectangle(New SolidBrush(colorBackground), Rectangle.FromLTRB(intXPos, r.Top, CInt(r.Left + (i + 1) * r.Width / m_lngNumDividersY), r.Bottom))
+                        Using brBand As New SolidBrush(colorBackground)
+                            _g.FillRectangle(brBand, Rectangle.FromLTRB(intXPos, r.Top, CInt(r.Left + (i + 1) * r.Width / m_lngNumDividersY), r.Bottom))
+                        End Using
                     Else
                         For j = 0 To m_lngNumX - 1
                             ' Cells are shifted up by an eighth of a row, the same offset the
                             ' horizontal category labels use.
                             dblLocalYPos = r.Top + j * dblLocalYStep - (dblLocalYStep * 0.125)
-                            _g.FillRectangle(New SolidBrush(colorBackground), Rectangle.FromLTRB(intXPos, CInt(dblLocalYPos), CInt(r.Left + (i + 1) * r.Width / m_lngNumDividersY), CInt(r.Top + (j + 1) * dblLocalYStep - (dblLocalYStep * 0.125))))
+                            Using brCell As New SolidBrush(colorBackground)
+                                _g.FillRectangle(brCell, Rectangle.FromLTRB(intXPos, CInt(dblLocalYPos), CInt(r.Left + (i + 1) * r.Width / m_lngNumDividersY), CInt(r.Top + (j + 1) * dblLocalYStep - (dblLocalYStep * 0.125))))
+                            End Using
                             ' This sets the colour for the next cell. Cell 0 takes the column
                             ' colour, so colours alternate down each column and across rows.
                             If (i + j) Mod 2 = 0 Then
@@ -113,12 +117,15 @@ Partial Public Class CrossingCharts
                 Else
                     rectCaption = New RectangleF(CSng(intXPos - CDbl(r.Width / m_lngNumDividersY / 2)), CSng(r.Bottom + 10), CSng(CDbl(r.Width / m_lngNumDividersY)), 20)
                 End If
-                _g.DrawString(dblCaption.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), rectCaption, strLabelStyle)
+                Using brCaption As New SolidBrush(m_YAxisColor)
+                    _g.DrawString(dblCaption.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, brCaption, rectCaption, strLabelStyle)
+                End Using
 
                 ' Clears the translate and rotate so they do not add up over the next divider.
                 _g.ResetTransform()
             Next i
         End If
+        penDot.Dispose()
         strLabelStyle.Alignment = StringAlignment.Center
 
         If m_blnShowDividersX Then
@@ -147,7 +154,9 @@ Partial Public Class CrossingCharts
                     ' The label is right-aligned in a box ending 10 px left of the plot and is
                     ' centred on its row.
                     rectLabel = New RectangleF(CSng(r.Left - intW - 10), CSng(r.Top + x * dblLocalYStep + dblLocalYStep / 2 - intH / 2), CSng(intW), CSng(intH))
-                    _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, New SolidBrush(m_XAxisColor), rectLabel, strLabelStyle)
+                    Using brLabel As New SolidBrush(m_XAxisColor)
+                        _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, brLabel, rectLabel, strLabelStyle)
+                    End Using
                 Next x
 
             ElseIf m_blnXAxisLabelsRotated Then
@@ -170,7 +179,9 @@ Partial Public Class CrossingCharts
                     ' own corner and is then placed.
                     _g.TranslateTransform(rectLabel.Left, rectLabel.Top, Drawing2D.MatrixOrder.Append)
                     rectLabel = New RectangleF(0, 0, rectLabel.Width, rectLabel.Height)
-                    _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, New SolidBrush(m_XAxisColor), rectLabel, strLabelStyle)
+                    Using brLabel As New SolidBrush(m_XAxisColor)
+                        _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, brLabel, rectLabel, strLabelStyle)
+                    End Using
                     _g.ResetTransform()
                 Next x
             Else
@@ -184,7 +195,9 @@ Partial Public Class CrossingCharts
                     _g.RotateTransform(90.0!)
                     _g.TranslateTransform(rectLabel.Left, rectLabel.Top, Drawing2D.MatrixOrder.Append)
                     rectLabel = New RectangleF(0, 0, rectLabel.Width, rectLabel.Height)
-                    _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, New SolidBrush(m_XAxisColor), rectLabel, strLabelStyle)
+                    Using brLabel As New SolidBrush(m_XAxisColor)
+                        _g.DrawString(CStr(m_arrItemsLegend(CInt(x))), m_XAxisValuesFont, brLabel, rectLabel, strLabelStyle)
+                    End Using
                     _g.ResetTransform()
                 Next x
             End If
@@ -283,14 +296,18 @@ Partial Public Class CrossingCharts
                             stBar = New Rectangle(CInt(intXMidPos + intLenghtBar), CInt(dblLocalYPos), -CInt(intLenghtBar), CInt(intLenghtTickBar))
                             ' The left gradient runs from cEnd at the outer end to cStart at the
                             ' axis.
-                            _g.FillRectangle(New LinearGradientBrush(stBar, cm, cStart, LinearGradientMode.Horizontal), stBar)
+                            Using brBar As New LinearGradientBrush(stBar, cm, cStart, LinearGradientMode.Horizontal)
+                                _g.FillRectangle(brBar, stBar)
+                            End Using
                         Else
                             cm = cStart
                             If intLenghtBar = 0 Then
                                 intLenghtBar = 1
                             End If
                             stBar = New Rectangle(CInt(intXMidPos), CInt(dblLocalYPos), CInt(intLenghtBar), CInt(intLenghtTickBar))
-                            _g.FillRectangle(New LinearGradientBrush(stBar, cStart, cm, LinearGradientMode.Horizontal), stBar)
+                            Using brBar As New LinearGradientBrush(stBar, cStart, cEnd, LinearGradientMode.Horizontal)
+                                _g.FillRectangle(brBar, stBar)
+                            End Using
                         End If
 
 
@@ -451,10 +468,12 @@ Partial Public Class CrossingCharts
                 dblXPos = r.Left + intX * stepX
                 _g.DrawLine(penXAXisLine, CSng(dblXPos), CSng(r.Bottom + 1), CSng(dblXPos), CSng(r.Bottom + m_XAxisTickLength))
             Next intX
+            penXAXisLine.Dispose()
         End If
 
         ' The zero plane is outlined only when data go below zero and surface drawing is on.
         If m_dblSeriesMinY < 0 And m_blnSurface Then
+            If gp IsNot Nothing Then gp.Dispose()
             gp = New System.Drawing.Drawing2D.GraphicsPath
             ' For example, bottom 300, slant 20, height 220 and middle/range 0.25 give base = 300
             ' - 20 - 0.25 * 200 = 230.
