@@ -66,7 +66,11 @@ Partial Public Class CrossingCharts
                     sngItemAngle = 90.0F
 
                     While en.MoveNext
+                        sngItemAngleEnd = 0.0F
                         Try
+                            ' The sweep in degrees is the item's share of the series total; a
+                            ' value of 25 in a series summing to 100 sweeps 90 degrees.
+                            sngItemAngleEnd = Math.Abs(en.Current) * 360.0F / m_dblSeriesRangeSumY(j)
 
                             ' Items past the end of m_arrSeriesColor keep the colours computed for
                             ' the previous item.
@@ -82,9 +86,6 @@ Partial Public Class CrossingCharts
                                 End If
                             End If
 
-                            ' The sweep in degrees is the item's share of the series total; a
-                            ' value of 25 in a series summing to 100 sweeps 90 degrees.
-                            sngItemAngleEnd = Math.Abs(en.Current) * 360.0F / m_dblSeriesRangeSumY(j)
                             sngItemStartAngle = sngItemAngle
 
                             ' Slices under one degree are neither drawn nor captioned, but the
@@ -133,9 +134,13 @@ Partial Public Class CrossingCharts
                                 ' Side layers use the second colour pair; only the top face uses
                                 ' the first.
                                 If intZ > 0 Then
-                                    _g.FillPath(New LinearGradientBrush(r3, fBottom2, fTop2, LinearGradientMode.Vertical), holepath)
+                                    Using br As New LinearGradientBrush(r3, fBottom2, fTop2, LinearGradientMode.Vertical)
+                                        _g.FillPath(br, holepath)
+                                    End Using
                                 Else
-                                    _g.FillPath(New LinearGradientBrush(r3, fBottom, fTop, LinearGradientMode.Vertical), holepath)
+                                    Using br As New LinearGradientBrush(r3, fBottom, fTop, LinearGradientMode.Vertical)
+                                        _g.FillPath(br, holepath)
+                                    End Using
                                 End If
                                 ' Captions and zones come only from the top face. When m_intDepth
                                 ' is 0 that face is also the m_intDepth layer, so nothing is
@@ -147,7 +152,7 @@ Partial Public Class CrossingCharts
                                             ' dblValue estimates the slice's horizontal extent and
                                             ' is compared with the widest expected caption.
                                             xPos = Math.Cos(CDbl(sngItemAngle) * Math.PI / 180) * (r2.Width / 2)
-                                            dblValue = Math.Cos(CDbl(sngItemAngle + sngItemAngleEnd) * Math.PI / 180) * (r2.Width / 2)
+                                            dblValue = Math.Cos(CDbl(sngItemAngle - sngItemAngleEnd) * Math.PI / 180) * (r2.Width / 2)
                                             dblValue = Math.Abs(Math.Max(dblValue, xPos) - Math.Min(dblValue, xPos))
 
                                             ' Direction of the slice bisector. xPos and yPos sit
@@ -171,7 +176,7 @@ Partial Public Class CrossingCharts
 
                                             Dim vc As ValueCaption = Nothing
                                             ' For any other style vc stays Nothing, and the call
-                                            ' below throws, which also skips the angle update.
+                                            ' below throws.
                                             Select Case Me.m_ValuesLocationStyle
                                                 Case STYLECAPTIONLOCATION.STYLECAPTIONLOCATION_INSIDE
                                                     ' A caption that fits goes inside the ring at 70% of
@@ -202,15 +207,18 @@ Partial Public Class CrossingCharts
                                         End If
                                     End If
                                 End If
+                                If Not (intZ <> m_intDepth AndAlso intZ = 0 AndAlso (Me.m_blnShowValues Or Me.m_blnHotSpots)) Then
+                                    holepath.Dispose()
+                                End If
                             End If
-                            ' An exception anywhere in the Try is swallowed before these two lines
-                            ' run, so the next item starts at this item's angle and reuses its
-                            ' index.
-                            sngItemAngle -= sngItemAngleEnd
-                            i += 1
 
                         Catch ex As Exception
 
+                        Finally
+                            ' The angle and index advance even when an item fails, so later
+                            ' slices keep their own angle, colour and caption.
+                            sngItemAngle -= sngItemAngleEnd
+                            i += 1
                         End Try
                     End While
                 Next
