@@ -84,6 +84,15 @@ Public Class ChartTests
         Assert.True(PixelsNear(chart.Image, Red) > 5)
     End Sub
 
+    <Theory>
+    <InlineData(STYLE2D3D.STYLE3D_LINE)>
+    <InlineData(STYLE2D3D.STYLE3D_STACKED_AREA)>
+    Public Sub ThreeDLinesAndAreasDrawASingleXValue(ByVal style As STYLE2D3D)
+        Dim chart = NewChart(style)
+        chart.SeriesFromString = "10;20"
+        Assert.Matches(">20[.,]00<", chart.CreateSVG(False))
+    End Sub
+
     <Fact>
     Public Sub RadarScaleLabelsRunFromTheMinimumToTheMaximum()
         Dim chart = NewChart(STYLE2D3D.STYLE2D_RADAR)

@@ -47,12 +47,12 @@ Partial Public Class CrossingCharts
         m_intValuesMaxWidth()
 
         ' Calculate geometric YScale factor.
-        If m_lngNumX = 0 Then Exit Sub
+        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
         ' j is the last series index, so the depth is split into j + 1 layers.
         j = UBound(m_arrSeries)
 
         ' Calculate X points.
-        k = CLng((r.Width - m_sngSlantX) / (m_lngNumX - 1))
+        k = CLng((r.Width - m_sngSlantX) / Math.Max(m_lngNumX - 1, 1))
 
         ' Draw 3D Grid With Values.
         m_DrawGrid3d_Start(r, k, False)
@@ -157,13 +157,13 @@ Partial Public Class CrossingCharts
 
                     End If
 
-                    ' Increase lngX and intValuePos.
-                    lngX = lngX + k
-                    intValuePos = intValuePos + 1
-
                 Catch ex As Exception
 
                 End Try
+
+                ' Increase lngX and intValuePos.
+                lngX = lngX + k
+                intValuePos = intValuePos + 1
 
             Next
 
@@ -173,6 +173,8 @@ Partial Public Class CrossingCharts
 
         ' Draw back 3d grid.
         m_DrawGrid3d_Box(r)
+
+        sf.Dispose()
 
     End Sub
     ''' <summary>
@@ -197,11 +199,11 @@ Partial Public Class CrossingCharts
         Dim iPos As Long, iValuePos As Long
 
         ' With no X values nothing is drawn, not even the grid.
-        If m_lngNumX = 0 Then Exit Sub
+        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
         j = UBound(m_arrSeries)
 
         ' Calculate X points.
-        k = CLng((r.Width - m_sngSlantX) / (m_lngNumX - 1))
+        k = CLng((r.Width - m_sngSlantX) / Math.Max(m_lngNumX - 1, 1))
 
         ' Draw 3D Grid With Values.
         m_DrawGrid3d_Start(r, k, True)
@@ -272,6 +274,7 @@ Partial Public Class CrossingCharts
 
                         ' Draw Values.
                         If m_blnShowValues Or m_blnHotSpots Then
+                            iPos = lngY
                             If iPos < 0 Then
                                 ' Draws the values over the 3d base plane.
                                 m_vcc.AddCaption(New ValueCaption(i, iValuePos, lngX, lngY_Depth - lngY + 10, objValue, lngX, lngY_Depth - lngY))
@@ -305,6 +308,8 @@ Partial Public Class CrossingCharts
         ' Draw back 3d grid.
         m_DrawGrid3d_Box(r)
 
+        sf.Dispose()
+
     End Sub
     ''' <summary>
     ''' Draws the accumulated values as 3D cylinders, with all negative values first and then the
@@ -324,7 +329,7 @@ Partial Public Class CrossingCharts
 
         ' Each cylinder fills one slot, so the width is split by m_lngNumX and not by m_lngNumX -
         ' 1 as in the point charts.
-        If m_lngNumX = 0 Then Exit Sub
+        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
         j = UBound(m_arrSeries)
 
         ' Calculate width and X points.
@@ -447,6 +452,8 @@ Partial Public Class CrossingCharts
 
         ' Draw back 3d grid.
         m_DrawGrid3d_Box(r)
+
+        sf.Dispose()
 
     End Sub
 
