@@ -63,10 +63,10 @@ Partial Public Class CrossingCharts
       Call BitBlt(HDCDest, 0, 0, Me.Width, Me.Height, HDCSrc, 0, 0, 13369376)
     End If
 
-    Call DeleteObject(hBmp)
-
     sourceGraphics.ReleaseHdc(HDCSrc)
     destination.ReleaseHdc(HDCDest)
+
+    Call DeleteObject(hBmp)
   End Sub
 
 
@@ -190,6 +190,7 @@ Partial Public Class CrossingCharts
       Dim i As Integer, dblMemoryY As Double, dblValuesHeight As Double
       Dim lngRects As Long
       Dim x1 As Long, x2 As Long, dblPreviousValue As Long
+      Dim dblPreviousY As Double
 
       lngRects = UBound(m_arrSeries, 1)
 
@@ -220,10 +221,11 @@ Partial Public Class CrossingCharts
 
             If dblPreviousValue <> -1 Then
               'pen, (x1, y1, x2, y2)
-              _g.DrawLine(m_CalculationLineStyle, CSng(x1 + dblPreviousValue), CSng(dblMemoryY - dblValuesHeight), CSng(x1 + x2), CSng(dblMemoryY))
+              _g.DrawLine(m_CalculationLineStyle, CSng(x1 + dblPreviousValue), CSng(dblPreviousY), CSng(x1 + x2), CSng(dblMemoryY))
             End If
             'x2 is our new x1
             dblPreviousValue = x2
+            dblPreviousY = dblMemoryY
           End If
 
           dblMemoryY += dblValuesHeight
@@ -250,21 +252,26 @@ Partial Public Class CrossingCharts
         dblMemoryY = r.Top + dblValuesHeight / 2
       End If
 
-      ' The array holds one point per calculation entry, in row order.
+      ' The array holds one point per valid calculation entry, in row order.
       Dim monitor(UBound(m_arrCalculation, 1)) As Point
+      Dim n As Integer = 0
 
       For i = 0 To UBound(m_arrCalculation, 1)
         Try
           If m_arrCalculation(i) > Double.MinValue Then
             yVal = CLng(((m_arrCalculation(i) - m_dblSeriesMinY) / m_dblSeriesRangeY) * r.Width - m_dblSeriesMiddleY / m_dblSeriesRangeY * r.Width)
-            monitor(i) = New Point(CInt(x1 + yVal), CInt(dblMemoryY))
+            monitor(n) = New Point(CInt(x1 + yVal), CInt(dblMemoryY))
+            n += 1
           End If
           dblMemoryY += dblValuesHeight
         Catch ex As Exception
         End Try
       Next
 
-      _g.DrawCurve(m_CalculationLineStyle, monitor)
+      If n > 1 Then
+        ReDim Preserve monitor(n - 1)
+        _g.DrawCurve(m_CalculationLineStyle, monitor)
+      End If
 
     End If
   End Sub
@@ -447,10 +454,12 @@ Partial Public Class CrossingCharts
         Dim pYVline As New Pen(m_YAxisColor)
         _g.DrawLine(pYVline, r.Left, r.Top, r.Right, r.Top)
         _g.DrawLine(pYVline, r.Left, r.Bottom, r.Right, r.Bottom)
+        pYVline.Dispose()
 
         pYVline = New Pen(m_XAxisColor)
         _g.DrawLine(pYVline, r.Left, r.Top, r.Left, r.Bottom)
         _g.DrawLine(pYVline, r.Right, r.Top, r.Right, r.Bottom)
+        pYVline.Dispose()
       End If
     End If
 
