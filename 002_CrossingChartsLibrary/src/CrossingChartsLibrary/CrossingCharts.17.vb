@@ -249,6 +249,7 @@ Namespace CrossingChartsLibrary
 
 
                     Dim PenY As New Pen(m_YAxisColor)
+                    Dim brushY As New SolidBrush(m_YAxisColor)
                     PenY.DashStyle = DashStyle.Dot
                     If m_YAxisLocation = STYLEYAXISLOCATION.STYLEYAXISLOCATION_LEFT Or m_YAxisLocation = STYLEYAXISLOCATION.STYLEYAXISLOCATION_BOTH Then
                         stl.Alignment = StringAlignment.Far
@@ -288,7 +289,7 @@ Namespace CrossingChartsLibrary
                                 rstr = New RectangleF(0, 0, rstr.Width, rstr.Height)
                             End If
 
-                            _g.DrawString(sval.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), rstr, stl)
+                            _g.DrawString(sval.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, brushY, rstr, stl)
                             _g.ResetTransform()
                         Next
 
@@ -325,10 +326,13 @@ Namespace CrossingChartsLibrary
                                 rstr = New RectangleF(0, 0, rstr.Width, rstr.Height)
                             End If
 
-                            _g.DrawString(sval.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), rstr, stl)
+                            _g.DrawString(sval.ToString(m_YAxisNumericFormat), m_YAxisValuesFont, brushY, rstr, stl)
                             _g.ResetTransform()
                         Next
                     End If
+                    brushY.Dispose()
+                    PenY.Dispose()
+                    stl.Dispose()
                 End If
 
                 If CInt(m_lngStyle) < 100 And Not m_blnCompositeMode Then
