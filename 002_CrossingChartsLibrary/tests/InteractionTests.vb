@@ -130,8 +130,11 @@ Public Class InteractionTests
         Dim chart As New TestChart(STYLE2D3D.STYLE2D_XY)
         chart.Series = {New ArrayList From {New Double() {0, 0}, New Double() {100, 50}}}
         chart.ZoomEnabled = True
-        Dim span As Double
-        AddHandler chart.AfterPaint, Sub(g) span = chart.XAxisScaleMaximumCalculated - chart.XAxisScaleMinimumCalculated
+        Dim span, ySpan As Double
+        AddHandler chart.AfterPaint, Sub(g)
+                                         span = chart.XAxisScaleMaximumCalculated - chart.XAxisScaleMinimumCalculated
+                                         ySpan = chart.YAxisScaleMaximumCalculated - chart.YAxisScaleMinimumCalculated
+                                     End Sub
         chart.RefreshChart()
         Assert.Equal(100.0, span)
         chart.ZoomFactor = 2
@@ -152,6 +155,19 @@ Public Class InteractionTests
             Threading.Thread.Sleep(10)
         Next
         Assert.True(chart.ZoomFactor > wheel)
+        ' Ranges away from zero narrow around their centres too.
+        chart.ZoomRestore()
+        chart.YAxisScaleMode = SCALEMODE.SCALEMODE_AUTOMATIC
+        chart.Series = {New ArrayList From {New Double() {100, 20}, New Double() {200, 70}}}
+        chart.RefreshChart()
+        Dim fullY = ySpan
+        chart.ZoomFactor = 2
+        For i = 1 To 40
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Next
+        Assert.InRange(span, 45, 55)
+        Assert.InRange(ySpan, fullY * 0.45, fullY * 0.55)
     End Sub
 
     <Fact>

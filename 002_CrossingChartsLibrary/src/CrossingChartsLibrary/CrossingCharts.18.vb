@@ -54,36 +54,45 @@ Namespace CrossingChartsLibrary
             Dim rect As New Rectangle(posx - pointSize / 2.0, posy - pointSize / 2.0, pointSize, pointSize)
             Select Case style
                 Case STYLEPOINT.STYLEPOINT_SQUARE_FILLED
-                    _g.FillRectangle(New SolidBrush(col), rect)
+                    Using br As New SolidBrush(col)
+                        _g.FillRectangle(br, rect)
+                    End Using
                     ' Filled markers get the shared black outline. Outline-only markers below are
                     ' drawn in the series colour.
                     _g.DrawRectangle(m_penBlack, rect)
 
                 Case STYLEPOINT.STYLEPOINT_CIRCLE_FILLED
-                    _g.FillEllipse(New SolidBrush(col), rect)
+                    Using br As New SolidBrush(col)
+                        _g.FillEllipse(br, rect)
+                    End Using
                     _g.DrawEllipse(m_penBlack, rect)
 
                 Case STYLEPOINT.STYLEPOINT_TRIANGLE_FILLED
                     Dim triangulo() As PointF = {New PointF(posx, posy - pointSize / 2.0), _
                                                  New PointF(posx + pointSize / 2.0, posy + pointSize / 2.0), _
                                                  New PointF(posx - pointSize / 2.0, posy + pointSize / 2.0)}
-                    _g.FillPolygon(New SolidBrush(col), triangulo)
+                    Using br As New SolidBrush(col)
+                        _g.FillPolygon(br, triangulo)
+                    End Using
                     _g.DrawPolygon(m_penBlack, triangulo)
 
                 Case STYLEPOINT.STYLEPOINT_SQUARE
-                    Dim pen As New Pen(col)
-                    _g.DrawRectangle(pen, rect)
+                    Using pen As New Pen(col)
+                        _g.DrawRectangle(pen, rect)
+                    End Using
 
                 Case STYLEPOINT.STYLEPOINT_CIRCLE
-                    Dim pen As New Pen(col)
-                    _g.DrawEllipse(pen, rect)
+                    Using pen As New Pen(col)
+                        _g.DrawEllipse(pen, rect)
+                    End Using
 
                 Case STYLEPOINT.STYLEPOINT_TRIANGLE
                     Dim triangulo() As PointF = {New PointF(posx, posy - pointSize / 2.0), _
                                                  New PointF(posx + pointSize / 2.0, posy + pointSize / 2.0), _
                                                  New PointF(posx - pointSize / 2.0, posy + pointSize / 2.0)}
-                    Dim pen As New Pen(col)
-                    _g.DrawPolygon(pen, triangulo)
+                    Using pen As New Pen(col)
+                        _g.DrawPolygon(pen, triangulo)
+                    End Using
 
             End Select
         End Sub
@@ -153,7 +162,9 @@ Namespace CrossingChartsLibrary
             Else
                 rectReal.Offset(0, 2)
             End If
-            _g.DrawString(label, font, New SolidBrush(textColor), rectReal, sf)
+            Using textBrush As New SolidBrush(textColor)
+                _g.DrawString(label, font, textBrush, rectReal, sf)
+            End Using
 
             'Devolvemos esta medida
             Return rectReal
@@ -358,21 +369,20 @@ Namespace CrossingChartsLibrary
         Private Sub m_ZoomApply()
             If m_lngStyle = STYLE2D3D.STYLE2D_XY Or m_lngStyle = STYLE2D3D.STYLE2D_XY_LINE Or m_lngStyle = STYLE2D3D.STYLE2D_XY_SPLINE Then
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.YAXIS_ONLY Then
-                    ' Zoom keeps each range's half-span fixed at media and narrows it by the zoom
-                    ' factor. For Y, media is (|max|+|min|)/2, which equals the half-span only
-                    ' when the range spans zero. For example, with min = -10, max = 10, factor 2
-                    ' and offset 0, media = 10 and the range becomes -5..5. The new values
-                    ' overwrite the stored range, so repeated calls compound.
-                    Dim media As Double = (Math.Abs(m_YAxisScaleMaximum) + Math.Abs(m_YAxisScaleMinimum)) / 2.0
+                    ' Zoom narrows each range around its centre by the zoom factor; media is the
+                    ' half-span. For example, with min = -10, max = 10, factor 2 and offset 0,
+                    ' media = 10 and the range becomes -5..5. The new values overwrite the stored
+                    ' range, so repeated calls compound.
+                    Dim media As Double = (m_YAxisScaleMaximum - m_YAxisScaleMinimum) / 2.0
                     m_YAxisScaleMinimum = m_YAxisScaleMinimum - m_ZoomOffsetY + media - (media / m_ZoomFactor)
                     m_YAxisScaleMaximum = m_YAxisScaleMaximum - m_ZoomOffsetY - media + (media / m_ZoomFactor)
                 End If
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.XAXIS_ONLY Then
-                    ' X takes the signed midpoint, not the absolute one. For example, with min =
-                    ' 0, max = 100 and factor 2, media = 50 and the range becomes 25..75. The
-                    ' offset shifts both ends by the same amount. A factor of 1 leaves only the
-                    ' shift, and a factor of 0 gives infinite limits.
-                    Dim media As Double = (m_XAxisScaleMaximumNumeric + m_XAxisScaleMinimumNumeric) / 2.0
+                    ' X takes the half-span too. For example, with min = 0, max = 100 and factor
+                    ' 2, media = 50 and the range becomes 25..75. The offset shifts both ends by
+                    ' the same amount. A factor of 1 leaves only the shift, and a factor of 0
+                    ' gives infinite limits.
+                    Dim media As Double = (m_XAxisScaleMaximumNumeric - m_XAxisScaleMinimumNumeric) / 2.0
                     m_XAxisScaleMinimumNumeric = m_XAxisScaleMinimumNumeric - m_ZoomOffsetX + media - (media / m_ZoomFactor)
                     m_XAxisScaleMaximumNumeric = m_XAxisScaleMaximumNumeric - m_ZoomOffsetX - media + (media / m_ZoomFactor)
                 End If
@@ -381,7 +391,7 @@ Namespace CrossingChartsLibrary
 
             ElseIf m_lngStyle = STYLE2D3D.STYLE2D_XY_LINE_DATETIME Or m_lngStyle = STYLE2D3D.STYLE2D_XY_DATETIME Then
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.YAXIS_ONLY Then
-                    Dim media As Double = (Math.Abs(m_YAxisScaleMaximum) + Math.Abs(m_YAxisScaleMinimum)) / 2.0
+                    Dim media As Double = (m_YAxisScaleMaximum - m_YAxisScaleMinimum) / 2.0
                     m_YAxisScaleMinimum = m_YAxisScaleMinimum - m_ZoomOffsetY + media - (media / m_ZoomFactor)
                     m_YAxisScaleMaximum = m_YAxisScaleMaximum - m_ZoomOffsetY - media + (media / m_ZoomFactor)
                 End If
@@ -403,21 +413,21 @@ Namespace CrossingChartsLibrary
                    m_lngStyle = STYLE2D3D.STYLE3D_XYZ_SURFACE_TRIANGLE Or m_lngStyle = STYLE2D3D.STYLE3D_XYZ_LINE Then
 
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.YAXIS_ONLY Then
-                    ' All three 3D axes use the absolute-value half-span, the same as the Y axis
-                    ' in the 2D styles. The Z axis zooms only in BOTH_AXIS or ZAXIS_ONLY mode.
-                    Dim media As Double = (Math.Abs(m_YAxisScaleMaximum) + Math.Abs(m_YAxisScaleMinimum)) / 2.0
+                    ' All three 3D axes use the half-span, the same as the 2D styles. The Z axis
+                    ' zooms only in BOTH_AXIS or ZAXIS_ONLY mode.
+                    Dim media As Double = (m_YAxisScaleMaximum - m_YAxisScaleMinimum) / 2.0
                     Dim menosMedia As Double = media / m_ZoomFactor
                     m_YAxisScaleMinimum = m_YAxisScaleMinimum - m_ZoomOffsetY + media - menosMedia
                     m_YAxisScaleMaximum = m_YAxisScaleMaximum - m_ZoomOffsetY - media + menosMedia
                 End If
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.XAXIS_ONLY Then
-                    Dim media As Double = (Math.Abs(m_XAxisScaleMaximumNumeric) + Math.Abs(m_XAxisScaleMinimumNumeric)) / 2.0
+                    Dim media As Double = (m_XAxisScaleMaximumNumeric - m_XAxisScaleMinimumNumeric) / 2.0
                     Dim menosMedia As Double = media / m_ZoomFactor
                     m_XAxisScaleMinimumNumeric = m_XAxisScaleMinimumNumeric - m_ZoomOffsetX + media - menosMedia
                     m_XAxisScaleMaximumNumeric = m_XAxisScaleMaximumNumeric - m_ZoomOffsetX - media + menosMedia
                 End If
                 If m_ZoomMode = ZOOM_MODE.BOTH_AXIS Or m_ZoomMode = ZOOM_MODE.ZAXIS_ONLY Then
-                    Dim media As Double = (Math.Abs(m_ZAxisScaleMaximumNumeric) + Math.Abs(m_ZAxisScaleMinimumNumeric)) / 2.0
+                    Dim media As Double = (m_ZAxisScaleMaximumNumeric - m_ZAxisScaleMinimumNumeric) / 2.0
                     Dim menosMedia As Double = media / m_ZoomFactor
                     m_ZAxisScaleMinimumNumeric = m_ZAxisScaleMinimumNumeric - m_ZoomOffsetZ + media - menosMedia
                     m_ZAxisScaleMaximumNumeric = m_ZAxisScaleMaximumNumeric - m_ZoomOffsetZ - media + menosMedia
