@@ -49,7 +49,9 @@ Partial Public Class CrossingCharts
             ' lower-right crescent.
             If m_blnShadow Then
                 Dim rShadow As Rectangle = Rectangle.FromLTRB(r.Left + 5, r.Top + 5, r.Right + 5, r.Bottom + 5)
-                _g.FillEllipse(New SolidBrush(cBackgroundShadow), rShadow)
+                Using shadowBrush As New SolidBrush(cBackgroundShadow)
+                    _g.FillEllipse(shadowBrush, rShadow)
+                End Using
             End If
 
             Dim grPath As New GraphicsPath
@@ -61,6 +63,8 @@ Partial Public Class CrossingCharts
             pthGrBrushBackground.CenterColor = cCenter
             _g.FillBubble(pthGrBrushBackground, r)
             _g.DrawEllipse(Me.m_GaugeBorderStyle(seriesIndex), r)
+            pthGrBrushBackground.Dispose()
+            grPath.Dispose()
 
 
             If Not m_GaugeRangeColors Is Nothing Then
@@ -86,7 +90,10 @@ Partial Public Class CrossingCharts
                         ' back along the inner edge, closing into a ring segment.
                         grPath.AddArc(rj, desplSweep + sweepAngle, -sweepAngle)
                         grPath.CloseFigure()
-                        _g.g.FillPath(New SolidBrush(cCurrentArc), grPath)
+                        Using arcBrush As New SolidBrush(cCurrentArc)
+                            _g.g.FillPath(arcBrush, grPath)
+                        End Using
+                        grPath.Dispose()
                         ' The outer rectangle is restored after each band, so every band uses the
                         ' same 95% inset instead of shrinking in turn.
                         r = rOuter
@@ -125,7 +132,9 @@ Partial Public Class CrossingCharts
                         y1 = CInt(y1 - mSS.Height)
                     End If
                     If m_blnYAxis Then
-                        _g.DrawString(valueString, m_YAxisValuesFont, New SolidBrush(m_YAxisColor), x1, y1)
+                        Using labelBrush As New SolidBrush(m_YAxisColor)
+                            _g.DrawString(valueString, m_YAxisValuesFont, labelBrush, x1, y1)
+                        End Using
                     End If
 
                     x1 = CInt(r.Left + r.Width / 2 + Math.Cos(dMarca) * (r.Width / 2) * 0.81)
@@ -178,6 +187,7 @@ Partial Public Class CrossingCharts
                         m_vcc.AddCaption(vc)
                     End If
                 End While
+                newColor.Dispose()
             End If
 
             ' center-pin.
@@ -194,6 +204,8 @@ Partial Public Class CrossingCharts
             pthGrBrushBackgroundCentralCircle.CenterColor = cCenter
             _g.FillBubble(pthGrBrushBackgroundCentralCircle, r)
             _g.DrawEllipse(m_GaugeCentralCircleBorderStyle(seriesIndex), r)
+            pthGrBrushBackgroundCentralCircle.Dispose()
+            grPath.Dispose()
 
         Catch ex As Exception
 
@@ -249,12 +261,13 @@ Partial Public Class CrossingCharts
                         rItem = New Rectangle(CInt(iPosX1), CInt(iPosY1 + itemSeparator), CInt(iPosX2 - iPosX1), CInt(itemHeight - itemSeparator * 2))
                         Me.m_DrawRectShadow(rItem, cBackgroundColor1, cBackgroundColor2)
                     Next
+                Catch ex As Exception
+                Finally
                     iSubItem += 1
                     ' Rows advance once per series item, not per triple, so every bar in one
                     ' item's array shares a row; the row counter keeps running across series, so
                     ' row n matches legend entry n.
                     iItemError += 1
-                Catch ex As Exception
                 End Try
             End While
         Next
@@ -277,7 +290,9 @@ Partial Public Class CrossingCharts
                         iPosX2 = ((enumArr.Current(j + 1).Ticks - m_XAxisMinDateTime.Ticks) / range) * r.Width + r.Left
                         If iPosX2 <= iPosX1 Then iPosX2 = iPosX1 + 1 Else If iPosX2 < iPosX1 + 1 Then iPosX2 += 1
                         rItem = New Rectangle(CInt(iPosX1), CInt(iPosY1 + itemSeparator), CInt(iPosX2 - iPosX1), CInt(itemHeight - itemSeparator * 2))
-                        Me._g.FillRectangle(New LinearGradientBrush(rItem, cRecColor1, cRecColor2, LinearGradientMode.Horizontal), rItem)
+                        Using barBrush As New LinearGradientBrush(rItem, cRecColor1, cRecColor2, LinearGradientMode.Horizontal)
+                            Me._g.FillRectangle(barBrush, rItem)
+                        End Using
                         Me._g.DrawRectangle(Me.m_arrSeriesBorderStyle(i), rItem)
 
                         ' Progress is capped at 1, and zero or negative values draw no stripe.
@@ -312,9 +327,10 @@ Partial Public Class CrossingCharts
                             End If
                         End If
                     Next
+                Catch ex As Exception
+                Finally
                     iSubItem += 1
                     iItemError += 1
-                Catch ex As Exception
                 End Try
             End While
         Next
@@ -327,7 +343,9 @@ Partial Public Class CrossingCharts
 
             If m_blnSurface Then Me._g.FillRectangle(m_SurfaceBrushStyle, New RectangleF(r.Left, r.Top, iPosX1 - r.Left, r.Height))
 
-            Me._g.DrawLine(New Pen(Color.Black, 2), iPosX1, r.Top, iPosX1, r.Bottom)
+            Using todayPen As New Pen(Color.Black, 2)
+                Me._g.DrawLine(todayPen, iPosX1, r.Top, iPosX1, r.Bottom)
+            End Using
 
 
             Dim sf As New StringFormat
@@ -343,7 +361,9 @@ Partial Public Class CrossingCharts
             rAxis = New RectangleF(0, 0, rAxis.Height, rAxis.Width)
 
             ' let's draw the string
-            Me._g.DrawString(Me.m_GanttTodayLabel, Me.m_YAxisTitleFont, New SolidBrush(Me.m_YAxisColor), rAxis, sf)
+            Using todayBrush As New SolidBrush(Me.m_YAxisColor)
+                Me._g.DrawString(Me.m_GanttTodayLabel, Me.m_YAxisTitleFont, todayBrush, rAxis, sf)
+            End Using
             ' This clears the whole transform, including any set before this method.
             Me._g.ResetTransform()
         End If
