@@ -198,10 +198,12 @@ Partial Public Class CrossingCharts
                     For lngIndex = 0 To UBound(m_arrLegendCaptions)
                         m_GraphicColor = m_arrLegendColors(lngIndex)
                         rect = New Rectangle(r.Left + 5, lngPosYCaption, m_intLegendHeight, m_intLegendHeight)
-                        _g.FillRectangle(m_GraphicColor, rect)
+                        If Not m_GraphicColor Is Nothing Then _g.FillRectangle(m_GraphicColor, rect)
                         _g.DrawRectangle(pen1, rect)
                         r1 = New RectangleF(r.Left + m_intLegendHeight + 10, lngPosYCaption, r.Width, m_intLegendHeight + 10)
-                        _g.DrawString(m_arrLegendCaptions(lngIndex), m_LegendFont, New SolidBrush(m_LegendColor), r1, sf)
+                        Using brCaption As New SolidBrush(m_LegendColor)
+                            _g.DrawString(m_arrLegendCaptions(lngIndex), m_LegendFont, brCaption, r1, sf)
+                        End Using
                         lngPosYCaption = lngPosYCaption + m_intLegendHeight + m_intLegendHeight / 5
                     Next
                 End If
@@ -209,6 +211,7 @@ Partial Public Class CrossingCharts
 
             Catch ex As Exception
             End Try
+            fontLegendGraphics.Dispose()
         End If
     End Sub
 
@@ -302,7 +305,7 @@ Partial Public Class CrossingCharts
 
                         rect = New Rectangle(lngPosXCaption, r1.Top + r1.Height / 2 - m_intLegendHeight / 2, m_intLegendHeight, m_intLegendHeight)
 
-                        _g.FillRectangle(m_GraphicColor, rect)
+                        If Not m_GraphicColor Is Nothing Then _g.FillRectangle(m_GraphicColor, rect)
                         _g.DrawRectangle(pen1, rect)
                         r1 = New RectangleF(lngPosXCaption + m_intLegendHeight + 5, r1.Top, lngSpaceBetween, r1.Height)
 
@@ -417,7 +420,7 @@ Partial Public Class CrossingCharts
             strRange = m_dblSeriesMinY.ToString(m_YAxisNumericFormat) & "..." & m_dblSeriesMaxY.ToString(m_YAxisNumericFormat)
             m_intLegendMaxWidthOneChart = _g.MeasureString(strRange, m_LegendFont).Width + 1
         Else
-            If m_blnItemsLegend And IsPie Then
+            If chart.ShowItemsLegend And chart.IsPie Then
                 For lngLoopItem = 0 To UBound(chart.ItemsLegend)
                     lngWidth = _g.MeasureString(chart.m_arrItemsLegend(lngLoopItem), m_LegendFont).Width
                     If lngWidth > lngMaxWidth Then
