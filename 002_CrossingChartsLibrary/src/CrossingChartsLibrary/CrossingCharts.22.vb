@@ -225,7 +225,7 @@ Partial Public Class CrossingCharts
         Dim dlgColor As New ColorDialog
 
         dlgColor.FullOpen = True
-        dlgColor.Color = m_YAxisColor
+        dlgColor.Color = ZAxisColor
         If dlgColor.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ZAxisColor = dlgColor.Color
             If Not m_blnAutoRefresh Then m_RefreshGraph(True)
