@@ -119,7 +119,7 @@ Partial Public Class CrossingCharts
                 If lngElements < lngTotElements Then
                     ReDim Preserve m_arrSeriesColor(lngTotElements - 1)
                     Do While lngElements < lngTotElements
-                        If m_lngStyle = STYLE2D3D.STYLE2D_GANTT Then
+                        If m_lngStyle = STYLE2D3D.STYLE2D_GANTT And lngElements > 0 Then
                             'All members would follow the same color unless User specifies the contrary
                             m_arrSeriesColor(lngElements) = m_arrSeriesColor(0)
                         Else
