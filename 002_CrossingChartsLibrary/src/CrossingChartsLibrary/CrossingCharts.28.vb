@@ -521,7 +521,7 @@ Partial Public Class CrossingCharts
             Try
                 ' Clear selection when only one item was selected and there is no caption being moved or the caption is the selected one.
                 If Me.m_ItemsSelected.Count = 1 And Me.m_EnableDragItemsWithoutSelection And (Me.m_caption Is Nothing Or Me.m_ItemsSelected.Contains(Me.m_caption)) Then
-                    Me.m_SelectionClear()
+                    If Me.m_SelectionClear() Then needselectionrefresh = True
                 End If
 
                 If Me.m_blnItemsSelectedDragged Then
