@@ -183,7 +183,7 @@ Partial Public Class CrossingCharts
                                     event2dItemDrag = True
                                     Exit For
                                 Else
-                                    If m_caption IsNot Nothing Then chart.ClearActiveItem() : event2dItemDrag = True
+                                    If chart.m_caption IsNot Nothing Then chart.ClearActiveItem() : event2dItemDrag = True
                                 End If
                             End If
                         Next chart
@@ -233,8 +233,11 @@ Partial Public Class CrossingCharts
         Dim dr As DialogResult = sSaveDialog.ShowDialog()
         If dr = Windows.Forms.DialogResult.OK Then
             Resolution = res
-            File.WriteAllBytes(sSaveDialog.FileName, CreatePDF(orientation, 50, True))
-            Resolution = resBackup
+            Try
+                File.WriteAllBytes(sSaveDialog.FileName, CreatePDF(orientation, 50, True))
+            Finally
+                Resolution = resBackup
+            End Try
         End If
     End Sub
 
@@ -462,18 +465,20 @@ Partial Public Class CrossingCharts
             End If
 
             If blnDraw Then
+                Dim br As New SolidBrush(m_YAxisColor)
                 If blnAcum Then
-                    _g.DrawString(((j * m_dblSeriesRangeYAcum) / iDividersY + m_dblSeriesMinYAcum).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), _
+                    _g.DrawString(((j * m_dblSeriesRangeYAcum) / iDividersY + m_dblSeriesMinYAcum).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, br, _
                          rText, sf)
                 Else
                     If m_YAxisScaleMode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
-                        _g.DrawString(m_YAxisValues(j).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), _
+                        _g.DrawString(m_YAxisValues(j).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, br, _
                              rText, sf)
                     Else
-                        _g.DrawString(((j * m_dblSeriesRangeY) / iDividersY + m_dblSeriesMinY).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, New SolidBrush(m_YAxisColor), _
+                        _g.DrawString(((j * m_dblSeriesRangeY) / iDividersY + m_dblSeriesMinY).ToString(m_YAxisNumericFormat), m_YAxisValuesFont, br, _
                          rText, sf)
                     End If
                 End If
+                br.Dispose()
             End If
             _g.ResetTransform()
         Next
@@ -481,7 +486,7 @@ Partial Public Class CrossingCharts
 
     ''' <summary>
     ''' Custom intervals without m_ZAxisValues place one divider per series, at the Z value stored
-    ''' in the series' first item (m_arrSeries(j)(0)(2)). A zero count falls back to 10.
+    ''' in the series' first item (m_arrSeries(j)(0)(2)). Otherwise a zero count falls back to 10.
     ''' </summary>
     Private Sub m_DrawGridXYZ_ZAxis(ByVal blnDraw As Boolean, ByVal r As Rectangle)
         Dim iDividersZ As Integer
@@ -493,8 +498,8 @@ Partial Public Class CrossingCharts
             End If
         Else
             iDividersZ = m_lngNumDividersZ
+            If iDividersZ = 0 Then iDividersZ = 10
         End If
-        If iDividersZ = 0 Then iDividersZ = 10
         ' vertical axis
         For j As Integer = 0 To iDividersZ
             Dim dbl1 As Double
