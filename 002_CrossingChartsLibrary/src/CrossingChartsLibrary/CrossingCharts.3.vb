@@ -499,7 +499,7 @@ Namespace CrossingChartsLibrary
                     ' First column: item # and caption
                     rectText = New RectangleF(rect.Left + 5, currentY, r.Width, lngRowHeight)
                     _g.DrawString(m_arrItemsLegend(cont - 1), m_DataTableFont, New SolidBrush(m_DataTableColor), rectText, sfTitle)
-                    dblX = dblXIterat + lngItemWidth + lngRowHeight
+                    dblX = dblXIterat + 15 + lngItemWidth + lngRowHeight
 
                     ' Rest of the columns:
                     rectText = New RectangleF(dblX, currentY, lngColumnWidth, lngRowHeight)
