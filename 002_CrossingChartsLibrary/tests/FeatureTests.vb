@@ -60,6 +60,23 @@ Public Class FeatureTests
     End Sub
 
     <Fact>
+    Public Sub SurfaceCustomIntervalsLabelEachColumnWithItsX()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SURFACE)
+        chart.ShowValues = False
+        chart.XAxisScaleMode = SCALEMODE.SCALEMODE_CUSTOM_INTERVALS
+        Dim factory As New SeriesFactory()
+        For z = 0 To 5 Step 5
+            If z > 0 Then factory.NewSerie()
+            For Each x In {10, 20, 40, 80}
+                factory.AddPoint(x, (x + z) Mod 3, z)
+            Next
+        Next
+        factory.ApplyTo(chart)
+        Dim labels = Regex.Matches(chart.CreateSVG(False), ">(\d+)[.,]00<").Cast(Of Match)().Select(Function(m) CInt(m.Groups(1).Value))
+        Assert.Subset(labels.ToHashSet(), New HashSet(Of Integer) From {10, 20, 40, 80})
+    End Sub
+
+    <Fact>
     Public Sub CalculationLineIsDrawnAndTheTrendLineFitsTheSeries()
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
         chart.SeriesFromString = "10,40,20;30,20,10"

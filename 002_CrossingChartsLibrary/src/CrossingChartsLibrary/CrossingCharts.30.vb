@@ -41,8 +41,8 @@ Partial Public Class CrossingCharts
             ' CInt throws OverflowException if the Long divider count exceeds the Integer range.
             iDivisionsCount = CInt(m_lngNumDividersZ)
         End If
-        ' Unlike the X axis, the fallback to 10 also applies in custom-interval mode.
-        If iDivisionsCount = 0 Then iDivisionsCount = 10
+        ' As on the X axis, the fallback to 10 applies only in evenly spaced mode.
+        If iDivisionsCount = 0 AndAlso Me.m_ZAxisScaleMode <> SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then iDivisionsCount = 10
 
 
         For i As Integer = 0 To iDivisionsCount
@@ -114,7 +114,9 @@ Partial Public Class CrossingCharts
                 ' at the grid edge.
                 If Me.m_ZAxisLabelsDockToChart Then p1 = m_GetScreenPositionByZValue(strValue)
                 _g.TranslateTransform(p1.X, p1.Y, MatrixOrder.Append)
-                _g.DrawString(strValue.ToString(Me.m_ZAxisNumericFormat), m_ZAxisValuesFont, New SolidBrush(Me.m_ZAxisColor), r2, SF)
+                Using brLabel As New SolidBrush(Me.m_ZAxisColor)
+                    _g.DrawString(strValue.ToString(Me.m_ZAxisNumericFormat), m_ZAxisValuesFont, brLabel, r2, SF)
+                End Using
             End If
             ' Reset on every pass so rotations do not accumulate across labels and later drawing
             ' starts untransformed.
@@ -142,7 +144,7 @@ Partial Public Class CrossingCharts
             Dim X As Double
             If m_XAxisScaleMode = CrossingChartsLibrary.SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
                 If Me.m_XAxisValues Is Nothing Then
-                    X = m_XAxisStart + (m_XAxisDirection * (Me.m_arrSeries(i)(0)(0) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
+                    X = m_XAxisStart + (m_XAxisDirection * (Me.m_arrSeries(0)(i)(0) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
                 Else
                     X = m_XAxisStart + (m_XAxisDirection * (Me.m_XAxisValues(i) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
                 End If
@@ -203,7 +205,7 @@ Partial Public Class CrossingCharts
             Dim X As Double
             If m_XAxisScaleMode = CrossingChartsLibrary.SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
                 If Me.m_XAxisValues Is Nothing Then
-                    X = m_XAxisStart + (m_XAxisDirection * (Me.m_arrSeries(i)(0)(0) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
+                    X = m_XAxisStart + (m_XAxisDirection * (Me.m_arrSeries(0)(i)(0) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
                 Else
                     X = m_XAxisStart + (m_XAxisDirection * (Me.m_XAxisValues(i) - m_dblSeriesMinX) * r.Width) / m_dblSeriesRangeX
                 End If
@@ -242,7 +244,7 @@ Partial Public Class CrossingCharts
 
                     If m_XAxisScaleMode = CrossingChartsLibrary.SCALEMODE.SCALEMODE_CUSTOM_INTERVALS Then
                         If Me.m_XAxisValues Is Nothing Then
-                            strValue = Val(Me.m_arrSeries(0)(iDivisionsCount - i)(0))
+                            strValue = Val(Me.m_arrSeries(0)(i)(0))
                         Else
                             strValue = Me.m_XAxisValues(i)
                         End If
@@ -417,7 +419,7 @@ Partial Public Class CrossingCharts
                     If blnDraw Then
                         _g.DrawString(Me.m_YAxisTitle, Me.m_YAxisTitleFont, New SolidBrush(Me.m_YAxisColor), txtRectangle, SF)
                     Else
-                        m_checkBoundaries(pt1.X - h - Me.m_sngYAxisWidth - m_sngYAxisWidth, pt1.Y)
+                        m_checkBoundaries(pt1.X - h - Me.m_sngYAxisWidth, pt1.Y)
                         m_checkBoundaries(pt1.X, pt1.Y - h - Me.m_sngYAxisWidth)
                         m_checkBoundaries(pt1.X, pt2.Y + h + Me.m_sngYAxisWidth)
                     End If
