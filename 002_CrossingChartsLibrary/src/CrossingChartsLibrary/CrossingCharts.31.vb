@@ -60,6 +60,7 @@ Partial Public Class CrossingCharts
 
                     ' The whole source image, in pixels, is stretched into r.
                     _g.g.DrawImage(m_GridBackgroundImage, r, 0, 0, m_GridBackgroundImage.Width, m_GridBackgroundImage.Height, GraphicsUnit.Pixel, imageAttributes)
+                    imageAttributes.Dispose()
                 Else
                     _g.g.DrawImage(m_GridBackgroundImage, r)
                 End If
@@ -459,7 +460,7 @@ Partial Public Class CrossingCharts
                 Dim r As Integer = CInt(Math.Round(value * tc.R - value * bc.R + bc.R))
                 Dim g As Integer = CInt(Math.Round(value * tc.G - value * bc.G + bc.G))
                 Dim b As Integer = CInt(Math.Round(value * tc.B - value * bc.B + bc.B))
-                Dim a As Integer = CInt(Math.Round(value * CByte(tc.A - bc.A) + bc.A))
+                Dim a As Integer = CInt(Math.Round(value * (CInt(tc.A) - CInt(bc.A)) + bc.A))
 
                 Return Color.FromArgb(Clamp255(a), Clamp255(r), Clamp255(g), Clamp255(b))
 
