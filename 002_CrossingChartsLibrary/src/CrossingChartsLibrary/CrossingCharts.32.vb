@@ -81,8 +81,9 @@ Partial Public Class CrossingCharts
         Try
             For i As Integer = 0 To upper - 1
                 'NOTE: x,y coordinates are swapped as when m_blnXYswap is False in m_DrawXYData !!!!
+                valueY2 = Double.MinValue
+                valueY0 = Double.MinValue
                 For j As Integer = 0 To UBound(m_arrDblSeries(i))
-                    valueY2 = valueY0 = Double.MinValue
                     quadIndex += 1
                     a = m_arrDblSeries(i)(j)(0)
                     b = m_arrDblSeries(i)(j)(1)
@@ -179,20 +180,20 @@ Partial Public Class CrossingCharts
                                 If vcs(i + 1, j) <> vcsIteration Then
                                     vcs(i + 1, j) = vcsIteration
                                     Dim yz2 As Object = New ValueCaption(i + 1, j, p1.X, p1.Y - 15, m_arrStrValueCaptions(i + 1)(j), vy, p1.X, p1.Y)
-                                    yz2.z = v0.z
+                                    yz2.z = v1.z
                                     m_vcc.AddCaption(yz2)
                                 End If
                                 If (vcs(i, j - 1) <> vcsIteration) Then
                                     vcs(i, j - 1) = vcsIteration
                                     Dim xz As Object = New ValueCaption(i, j - 1, p3.X, p3.Y - 15, m_arrStrValueCaptions(i)(j - 1), yPrev, p3.X, p3.Y)
-                                    xz.z = v0.z
+                                    xz.z = v2.z
                                     m_vcc.AddCaption(xz)
                                 End If
 
                                 If (vcs(i + 1, j - 1) <> vcsIteration) Then
                                     vcs(i + 1, j - 1) = vcsIteration
                                     Dim xz2 As Object = New ValueCaption(i + 1, j - 1, p2.X, p2.Y - 15, m_arrStrValueCaptions(i + 1)(j - 1), vyPrev, p2.X, p2.Y)
-                                    xz2.z = v0.z
+                                    xz2.z = v3.z
                                     m_vcc.AddCaption(xz2)
                                 End If
                             End If
@@ -239,6 +240,8 @@ Partial Public Class CrossingCharts
                 End If
             Next
             If gp.PointCount > 0 Then _g.DrawPath(pn, gp)
+            gp.Dispose()
+            tbrush.Dispose()
         ElseIf m_SurfaceGradientSmooth Then
             Dim pts(3) As PointF
             Dim cls(3) As Color
@@ -278,6 +281,7 @@ Partial Public Class CrossingCharts
                     If wireOn Then
                         _g.DrawPolygon(pn, pts)
                     End If
+                    pgb.Dispose()
                 Catch ex As Exception
                 End Try
             Next
@@ -423,10 +427,13 @@ Partial Public Class CrossingCharts
                 End If
             Next
         Next
-        m_vcc.SortByZ()
         For m As Integer = 1 To triCount
             With triList(m)
-                If Not m_SurfaceWireOnly Then _g.FillPolygon(New SolidBrush(.color), New PointF() {.p0, .p1, .p2})
+                If Not m_SurfaceWireOnly Then
+                    Using triBrush As New SolidBrush(.color)
+                        _g.FillPolygon(triBrush, New PointF() {.p0, .p1, .p2})
+                    End Using
+                End If
                 ' The outline is drawn in both modes; only the fill depends on m_SurfaceWireOnly.
                 _g.DrawPolygon(m_arrSeriesLineStyle(0), New PointF() {.p0, .p1, .p2})
                 If m_blnShowValues Or m_blnHotSpots Then
@@ -435,6 +442,7 @@ Partial Public Class CrossingCharts
                 End If
             End With
         Next
+        m_vcc.SortByZ()
         m_DrawGridXYZ_End(r, True, False)
     End Sub
 
