@@ -60,6 +60,10 @@ Public Class InteractionTests
         Assert.Equal(4, chart.SelectionItems.Count)
         chart.SelectionClear()
         Assert.Empty(chart.SelectionItems)
+        chart.SelectionMaxCount = 1
+        chart.SelectionAddItem(0, 0)
+        chart.SelectionAddItem(0, 1)
+        Assert.Single(chart.SelectionItems)
     End Sub
 
     <Theory, InlineData(99, 4), InlineData(2, 2)>

@@ -62,9 +62,9 @@ Partial Public Class CrossingCharts : Inherits UserControl : Implements ICloneab
         ' Records whether the item was already selected, including when blnOnlyAdd kept it in
         ' place.
         m_blnValueCaptionClickedWasSelected = blnWasSelected
-        ' An unselected item is refused once the count is above m_SelectionMaxCount. In that case
-        ' no grid cell changes and the return is False.
-        If Not blnWasSelected And m_ItemsSelected.Count <= m_SelectionMaxCount Then
+        ' An unselected item is refused once the count has reached m_SelectionMaxCount. In that
+        ' case no grid cell changes and the return is False.
+        If Not blnWasSelected And m_ItemsSelected.Count < m_SelectionMaxCount Then
             m_ItemsSelected.Add(hotSpot)
             m_DictSelectedItems.Add(hotSpot.dictIndex, hotSpot)
             ' finalcheck
@@ -388,6 +388,7 @@ Partial Public Class CrossingCharts : Inherits UserControl : Implements ICloneab
             If Value Then
                 ValidateParameters()
                 ValidateZoomScaleParameters()
+                RemoveHandler timerZoom.Tick, AddressOf TimerEventProcessor
                 AddHandler timerZoom.Tick, AddressOf TimerEventProcessor
                 ' The timer fires every 10 ms. Disabling zoom only stops it.
                 timerZoom.Interval = 10
