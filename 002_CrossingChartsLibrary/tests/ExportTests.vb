@@ -45,7 +45,7 @@ Public Class ExportTests
             Assert.StartsWith("%PDF-", text)
             Assert.Contains("/Subtype/Image", text)
             Assert.Single(RegularExpressions.Regex.Matches(text, "/Type/Page\b").Cast(Of Object)())
-            Assert.Contains("%%EOF", text)
+            Assert.EndsWith("%%EOF", text.TrimEnd())
         Next
     End Sub
 

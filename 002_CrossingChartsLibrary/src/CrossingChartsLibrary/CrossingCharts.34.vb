@@ -487,9 +487,6 @@ Partial Public Class CrossingCharts
         End Get
         Set(ByVal Value As Boolean)
             m_blnShadowSmooth = Value
-            If Value = False Then
-                m_blnXAxisLabelsRotated90 = False
-            End If
             m_RefreshGraph(False)
         End Set
     End Property
@@ -837,8 +834,8 @@ Partial Public Class CrossingCharts
 
         pdf.Save(pdfStream)
 
-        Dim buffer As Byte() = pdfStream.GetBuffer
-        ' Only the local reference is cleared; buffer still refers to the stream's byte array.
+        Dim buffer As Byte() = pdfStream.ToArray
+        ' Only the local reference is cleared; buffer holds a copy of the written bytes.
         pdfStream = Nothing
 
         Return buffer
