@@ -95,7 +95,9 @@ Partial Public Class CrossingCharts
                                 bar = New Rectangle(CInt(y), e, width, -d)
                                 ' Start and end colors are swapped for bars below the baseline, so
                                 ' their gradient runs the other way.
-                                _g.FillRectangle(New LinearGradientBrush(bar, zcEnd, zcStart, LinearGradientMode.Vertical), bar)
+                                Using lgb As New LinearGradientBrush(bar, zcEnd, zcStart, LinearGradientMode.Vertical)
+                                    _g.FillRectangle(lgb, bar)
+                                End Using
                             Else
                                 If d = 0 Then d = 1
                                 bar = New Rectangle(CInt(y), e - d, width, d)
@@ -107,7 +109,9 @@ Partial Public Class CrossingCharts
                                         _g.FillRectangle(Me.m_arrSeriesFillStyle(a), bar)
                                     End If
                                 Else
-                                    _g.FillRectangle(New LinearGradientBrush(bar, zcStart, zcEnd, LinearGradientMode.Vertical), bar)
+                                    Using lgb As New LinearGradientBrush(bar, zcStart, zcEnd, LinearGradientMode.Vertical)
+                                        _g.FillRectangle(lgb, bar)
+                                    End Using
                                 End If
                             End If
 
@@ -133,10 +137,10 @@ Partial Public Class CrossingCharts
 
                         End If
 
-                        b += 1
                     Catch ex As Exception
 
                     End Try
+                    b += 1
 
                 Loop
             Next
@@ -205,11 +209,11 @@ Partial Public Class CrossingCharts
 
                                 Me.m_DrawRectShadow(bar, zcStart, zcEnd)
 
-                                block += x
                             End If
                         Catch ex As Exception
 
                         End Try
+                        block += x
 
                     Loop
                 Next
@@ -250,8 +254,12 @@ Partial Public Class CrossingCharts
 
                             ' The line between the index-0 and index-1 values is drawn before the
                             ' body, so the body covers its middle.
-                            _g.DrawLine(New Pen(Color.Black, 2.0F), CSng(bar.Left + bar.Width / 2), CSng(y - c), CSng(bar.Left + bar.Width / 2), CSng(y - d))
-                            _g.FillRectangle(New LinearGradientBrush(bar, zcEnd, zcStart, LinearGradientMode.Vertical), bar)
+                            Using pn As New Pen(Color.Black, 2.0F)
+                                _g.DrawLine(pn, CSng(bar.Left + bar.Width / 2), CSng(y - c), CSng(bar.Left + bar.Width / 2), CSng(y - d))
+                            End Using
+                            Using lgb As New LinearGradientBrush(bar, zcEnd, zcStart, LinearGradientMode.Vertical)
+                                _g.FillRectangle(lgb, bar)
+                            End Using
                             _g.DrawRectangle(Me.m_arrSeriesBorderStyle(a), bar)
 
                             If (Me.m_blnShowValues Or Me.m_blnHotSpots) Then
@@ -276,11 +284,11 @@ Partial Public Class CrossingCharts
                             End If
 
                             cnt += 1
-                            block += x
                         End If
                     Catch ex As Exception
 
                     End Try
+                    block += x
 
                 Loop
             Next
@@ -324,10 +332,12 @@ Partial Public Class CrossingCharts
 
                             ' Vertical line between the index-0 and index-1 values at the center
                             ' of this series' column.
-                            _g.DrawLine(New Pen(Me.m_arrSeriesColor(a), 2.0F), CSng(z + y / 2), CSng(e - d), CSng(z + y / 2), CSng(e - c))
-                            ' Tick at the index-2 value, from the column center to y / 1.5. With y
-                            ' = 30 it runs from z + 15 to z + 20.
-                            _g.DrawLine(New Pen(Me.m_arrSeriesColor(a), 2.0F), CSng(z + y / 2), CSng(e - b), CSng(z + (y / 1.5)), CSng(e - b))
+                            Using pn As New Pen(Me.m_arrSeriesColor(a), 2.0F)
+                                _g.DrawLine(pn, CSng(z + y / 2), CSng(e - d), CSng(z + y / 2), CSng(e - c))
+                                ' Tick at the index-2 value, from the column center to y / 1.5. With y
+                                ' = 30 it runs from z + 15 to z + 20.
+                                _g.DrawLine(pn, CSng(z + y / 2), CSng(e - b), CSng(z + (y / 1.5)), CSng(e - b))
+                            End Using
 
 
                             If (Me.m_blnShowValues Or Me.m_blnHotSpots) Then
@@ -335,14 +345,13 @@ Partial Public Class CrossingCharts
                             End If
 
                             i += 1
-
-                            z += x
                         End If
                     Catch ex As Exception
-                        ' Unlike the other charts, a failing item shows the exception text, then
-                        ' the loop goes on.
-                        MessageBox.Show(ex.ToString)
+                        ' Unlike the other charts, a failing item writes the exception text to the
+                        ' debug output, then the loop goes on.
+                        System.Diagnostics.Debug.WriteLine(ex.ToString)
                     End Try
+                    z += x
 
                 Loop
             Next
