@@ -100,8 +100,11 @@ Namespace CrossingChartsLibrary
 							If dblBarHeight < 1 Then dblBarHeight = 1
 							rectBar = New Rectangle(dblPointX + (dblBarWidth) / 2 - m_sngCalcThickness(dblBarWidth) / 2, dblBarTopY - dblPointY2, m_sngCalcThickness(dblBarWidth), dblBarHeight)
 
-							_g.FillRectangle(New LinearGradientBrush(rectBar, c, c1, LinearGradientMode.Vertical), rectBar)
+							Using brBar As New LinearGradientBrush(rectBar, c, c1, LinearGradientMode.Vertical)
+								_g.FillRectangle(brBar, rectBar)
+							End Using
 							m_DrawRectShadow(rectBar, shadow1, shadow2)
+							layer += 1
 							dblPointX += (dblWidthPerSample)
 					Catch ex As Exception
 					End Try
@@ -149,7 +152,9 @@ Namespace CrossingChartsLibrary
 						End If
 						If dblBarHeight < 1 Then dblBarHeight = 1
 						rectBar = New Rectangle(dblPointX + (dblBarWidth) / 2 - m_sngCalcThickness(dblBarWidth) / 2, dblBarTopY - dblPointY2, m_sngCalcThickness(dblBarWidth), dblBarHeight)
-						_g.FillRectangle(New LinearGradientBrush(rectBar, c, c1, LinearGradientMode.Vertical), rectBar)
+						Using brBar As New LinearGradientBrush(rectBar, c, c1, LinearGradientMode.Vertical)
+							_g.FillRectangle(brBar, rectBar)
+						End Using
 
 						Me._g.DrawRectangle(m_arrSeriesBorderStyle(lngCount), rectBar)
 
@@ -324,7 +329,8 @@ Namespace CrossingChartsLibrary
 				'
 				'Draw the lines
 				'
-				If lngNumPoints > 0 Then
+				If lngCountSeriesData > 1 Then
+					ReDim Preserve apntDrawn(0 To lngCountSeriesData - 1)
 					_g.DrawCurve(Me.m_arrSeriesLineStyle(lngCountSeries), apntDrawn)
 
 				End If
@@ -411,12 +417,14 @@ Namespace CrossingChartsLibrary
 				'
 				'Draw the lines
 				'
-				If lngNumPoints > 0 Then
+				If lngCountSeriesData > 1 Then
+					ReDim Preserve apntDrawn(0 To lngCountSeriesData - 1)
 					' AddLines joins the points with straight segments in list order, with no
 					' sorting by X.
-					Dim myPath As New GraphicsPath
-					myPath.AddLines(apntDrawn)
-					_g.DrawPath(Me.m_arrSeriesLineStyle(lngCountSeries), myPath)
+					Using myPath As New GraphicsPath
+						myPath.AddLines(apntDrawn)
+						_g.DrawPath(Me.m_arrSeriesLineStyle(lngCountSeries), myPath)
+					End Using
 				End If
 			Next
 
@@ -453,6 +461,7 @@ Namespace CrossingChartsLibrary
 
 				'
 
+				ReDim apntDrawn(0 To m_lngNumX - 1)
 				lngCountSeriesData = 0
 
 				For Each arrPointSeries In m_arrSeries(lngCountSeries)
@@ -475,11 +484,13 @@ Namespace CrossingChartsLibrary
 						'Draw error bar
 						'
 
-						_g.DrawLine(New Pen(m_arrSeriesColor(lngCountSeries)), dblPointX, dblPointY + dblDeviationY, dblPointX, dblPointY - dblDeviationY)
-						' The caps reach one pixel past the point size on each side, so they stay
-						' visible around a drawn point.
-						_g.DrawLine(New Pen(m_arrSeriesColor(lngCountSeries)), dblPointX - m_PointSize - 1, dblPointY + dblDeviationY, dblPointX + m_PointSize + 1, dblPointY + dblDeviationY)
-						_g.DrawLine(New Pen(m_arrSeriesColor(lngCountSeries)), dblPointX - m_PointSize - 1, dblPointY - dblDeviationY, dblPointX + m_PointSize + 1, dblPointY - dblDeviationY)
+						Using penDev As New Pen(m_arrSeriesColor(lngCountSeries))
+							_g.DrawLine(penDev, dblPointX, dblPointY + dblDeviationY, dblPointX, dblPointY - dblDeviationY)
+							' The caps reach one pixel past the point size on each side, so they stay
+							' visible around a drawn point.
+							_g.DrawLine(penDev, dblPointX - m_PointSize - 1, dblPointY + dblDeviationY, dblPointX + m_PointSize + 1, dblPointY + dblDeviationY)
+							_g.DrawLine(penDev, dblPointX - m_PointSize - 1, dblPointY - dblDeviationY, dblPointX + m_PointSize + 1, dblPointY - dblDeviationY)
+						End Using
 
 						apntDrawn(lngCountSeriesData) = New Point(dblPointX, dblPointY)
 
@@ -500,7 +511,10 @@ Namespace CrossingChartsLibrary
 				'
 				'Draw the lines
 				'
-				_g.DrawCurve(Me.m_arrSeriesLineStyle(lngCountSeries), apntDrawn)
+				ReDim Preserve apntDrawn(0 To lngCountSeriesData - 1)
+				If lngCountSeriesData > 1 Then
+					_g.DrawCurve(Me.m_arrSeriesLineStyle(lngCountSeries), apntDrawn)
+				End If
 
 				'
 				'Draw points
