@@ -67,9 +67,7 @@ Partial Public Class CrossingCharts
                             p.DashStyle = m_arrSeriesLineStyle(CInt(iY)).DashStyle
                             p.Width = m_arrSeriesLineStyle(CInt(iY)).Width
                             _g.DrawLine(p, x1, y1, xPos2, yPos2) 'Mod 2/11/2003
-
-                            x1 = xPos2
-                            y1 = yPos2
+                            p.Dispose()
 
                             If m_blnShowValues Or m_blnHotSpots Then
                                 Dim vc As ValueCaption
@@ -83,6 +81,9 @@ Partial Public Class CrossingCharts
                                 vc.Caption = CDate(enums.Current(0)).ToString(m_HotSpotDateTimeFormat) & ":" & (CDbl(enums.Current(1))).ToString(m_HotSpotNumericFormat) 'Value field
                                 m_vcc.AddCaption(vc)
                             End If
+
+                            x1 = xPos2
+                            y1 = yPos2
                         Else
                             'no point drawn...
                             y1 = -1
@@ -111,7 +112,7 @@ Partial Public Class CrossingCharts
                         yPos2 = yBottom - (((enums.Current(1) - m_dblSeriesMinY) / m_dblSeriesRangeY * r.Height) - ((m_dblSeriesMiddleY / m_dblSeriesRangeY) * r.Height))
                         '###############################             
 
-                        DrawPoint(xPos2, yPos2, CInt(iY))
+                        If enums.Current(1) IsNot Nothing Then DrawPoint(xPos2, yPos2, CInt(iY))
                     Catch ex As Exception
 
                     End Try
@@ -196,6 +197,8 @@ Partial Public Class CrossingCharts
 
                             'Draw here
                             _g.FillBubble(psb1, rectShadow)
+                            psb1.Dispose()
+                            path1.Dispose()
                         End If
                         Dim path As New GraphicsPath()
                         path.AddEllipse(rect)
@@ -210,12 +213,18 @@ Partial Public Class CrossingCharts
 
                         'Draw here
                         _g.FillBubble(psb, rect)
+                        psb.Dispose()
+                        path.Dispose()
                     Else
 
                         'Can't fill a bubble with negative values... so let's draw an empty one to indicate which are the negative values.
-                        _g.FillBubble(New SolidBrush(Color.White), rect)
+                        Using sbWhite As New SolidBrush(Color.White)
+                            _g.FillBubble(sbWhite, rect)
+                        End Using
                     End If
-                    _g.DrawEllipse(New Pen(Color.FromArgb(32, 0, 0, 0), 1), rect)
+                    Using penEdge As New Pen(Color.FromArgb(32, 0, 0, 0), 1)
+                        _g.DrawEllipse(penEdge, rect)
+                    End Using
 
                     If m_blnShowValues Or m_blnHotSpots Then
                         Dim vc As ValueCaption
@@ -330,11 +339,10 @@ Partial Public Class CrossingCharts
                         End If
 
                         typ(ti) -= dblBarHeight
-
-                        xPos1 += dblAxisXRange
                     Catch ex As Exception
 
                     End Try
+                    xPos1 += dblAxisXRange
                 Loop
             Next
         End If
@@ -367,7 +375,9 @@ Partial Public Class CrossingCharts
 
                         rect = New Rectangle(CLng(xPos1), CLng(r.Bottom - yp(ti)), CLng(dblBarXThickness), CLng(dblBarHeight))
                         ' Shadows were painted in the earlier pass, so the bars cover them.
-                        _g.FillRectangle(New LinearGradientBrush(rect, Color1, Color2, LinearGradientMode.Vertical), rect)
+                        Using lgb As New LinearGradientBrush(rect, Color1, Color2, LinearGradientMode.Vertical)
+                            _g.FillRectangle(lgb, rect)
+                        End Using
                         _g.DrawRectangle(m_arrSeriesBorderStyle(iY), rect)
 
                         If m_blnShowValues Or m_blnHotSpots Then
@@ -381,11 +391,10 @@ Partial Public Class CrossingCharts
                     End If
 
                     yp(ti) -= dblBarHeight
-
-                    xPos1 += dblAxisXRange
                 Catch ex As Exception
 
                 End Try
+                xPos1 += dblAxisXRange
             Loop
         Next
 
@@ -463,11 +472,10 @@ Partial Public Class CrossingCharts
                                 typ(ti) -= dblBarHeight
                             End If
                         End If
-
-                        xPos1 += dblAxisXRange
                     Catch ex As Exception
 
                     End Try
+                    xPos1 += dblAxisXRange
                 Loop
             Next
         End If
@@ -489,7 +497,9 @@ Partial Public Class CrossingCharts
                         If dblBarHeight > 0 Then
 
                             rect = New Rectangle(CLng(xPos1), CLng(r.Bottom - yp(ti)), CLng(dblBarXThickness), CLng(dblBarHeight))
-                            _g.FillRectangle(New LinearGradientBrush(rect, Color1, Color2, LinearGradientMode.Vertical), rect)
+                            Using lgb As New LinearGradientBrush(rect, Color1, Color2, LinearGradientMode.Vertical)
+                                _g.FillRectangle(lgb, rect)
+                            End Using
                             _g.DrawRectangle(m_arrSeriesBorderStyle(iY), rect)
 
                             If m_blnShowValues Or m_blnHotSpots Then
@@ -505,10 +515,10 @@ Partial Public Class CrossingCharts
                             yp(ti) -= dblBarHeight
                         End If
                     End If
-                    xPos1 += dblAxisXRange
                 Catch ex As Exception
 
                 End Try
+                xPos1 += dblAxisXRange
             Loop
         Next
     End Sub
