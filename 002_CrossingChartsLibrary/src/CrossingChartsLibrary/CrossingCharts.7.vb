@@ -155,11 +155,10 @@ Partial Public Class CrossingCharts
       ' Get the bottom line position
       lngNull = r.Bottom - (m_dblSeriesMiddleY / m_dblSeriesRangeY) * r.Height
 
-      ' Holds m_lngNumX points and is reused for every series. DrawCurve always receives all of
-      ' them, including slots this series did not fill. An item past m_lngNumX throws and is
-      ' skipped by the catch.
-      ReDim pntArray(m_lngNumX - 1)
+      ' Holds m_lngNumX points and is recreated for every series. DrawCurve receives only the
+      ' slots this series filled. An item past m_lngNumX throws and is skipped by the catch.
       For intSeriesID = 0 To intNumSeg
+        ReDim pntArray(m_lngNumX - 1)
         lngOldData = -1
 
         ' Loop through the x-axis
@@ -190,7 +189,10 @@ Partial Public Class CrossingCharts
           Catch e As Exception
           End Try
         Loop
-        _g.DrawCurve(m_arrSeriesLineStyle(intSeriesID), pntArray)
+        If (intCount > 1) Then
+          ReDim Preserve pntArray(intCount - 1)
+          _g.DrawCurve(m_arrSeriesLineStyle(intSeriesID), pntArray)
+        End If
       Next ' intSeriesID
 
 
@@ -246,19 +248,19 @@ Partial Public Class CrossingCharts
       End If
 
       ' Get the bottom line position
-      lngNull = r.Bottom - (m_dblSeriesMiddleY / m_dblSeriesRangeY) * r.Height
+      lngNull = r.Bottom - (m_dblSeriesMiddleYAcum / m_dblSeriesRangeYAcum) * r.Height
 
-      ReDim pntArray(m_lngNumX - 1)
       ' Series are filled from the highest index down, so each lower index is painted over the
       ' ones drawn before it in the stacked layout.
       For intSeriesID = intNumSeg To 0 Step -1
+        ReDim pntArray(m_lngNumX - 1)
         lngOldData = -1
 
         ' Loop through the x-axis
         en = m_arrSeriesAcum(intSeriesID).GetEnumerator
         ' Starts at -1 and is incremented first, so after the loop it indexes the last filled
-        ' point used by the closing lines below. An empty series leaves it at -1, and pntArray(-1)
-        ' then throws outside any Try.
+        ' point used by the closing lines below. A series of fewer than two points draws no
+        ' area.
         intCount = -1
         Do While en.MoveNext
           Try
@@ -284,17 +286,21 @@ Partial Public Class CrossingCharts
           End Try
         Loop
 
-        MyGP = New System.Drawing.Drawing2D.GraphicsPath()
-        'Create polygon
-        MyGP.AddCurve(pntArray)
-        ' The area closes down to r.Bottom, not to lngNull, then runs along the bottom back to the
-        ' first x.
-        MyGP.AddLine(pntArray(intCount), New PointF(pntArray(intCount).X, r.Bottom))
-        MyGP.AddLine(New PointF(pntArray(intCount).X, r.Bottom), New PointF(pntArray(0).X, r.Bottom))
-        MyGP.CloseFigure()
+        If (intCount > 0) Then
+          ReDim Preserve pntArray(intCount)
+          MyGP = New System.Drawing.Drawing2D.GraphicsPath()
+          'Create polygon
+          MyGP.AddCurve(pntArray)
+          ' The area closes down to r.Bottom, not to lngNull, then runs along the bottom back to the
+          ' first x.
+          MyGP.AddLine(pntArray(intCount), New PointF(pntArray(intCount).X, r.Bottom))
+          MyGP.AddLine(New PointF(pntArray(intCount).X, r.Bottom), New PointF(pntArray(0).X, r.Bottom))
+          MyGP.CloseFigure()
 
-        _g.FillPath(m_arrSeriesFillStyle(intSeriesID), MyGP)
-        _g.DrawCurve(m_arrSeriesLineStyle(intSeriesID), pntArray)
+          _g.FillPath(m_arrSeriesFillStyle(intSeriesID), MyGP)
+          _g.DrawCurve(m_arrSeriesLineStyle(intSeriesID), pntArray)
+          MyGP.Dispose()
+        End If
 
       Next ' intSeriesID
 
@@ -365,15 +371,17 @@ Partial Public Class CrossingCharts
         en = m_arrSeries(intSeries).GetEnumerator
         Do While en.MoveNext
           Try
-            ' Gets the pixel value for the data point
-            lngValheight = ((en.Current - m_dblSeriesMinY) / m_dblSeriesRangeY) * r.Height - ((m_dblSeriesMiddleY / m_dblSeriesRangeY) * r.Height)
+            If (Not (en.Current Is Nothing)) Then
+              ' Gets the pixel value for the data point
+              lngValheight = ((en.Current - m_dblSeriesMinY) / m_dblSeriesRangeY) * r.Height - ((m_dblSeriesMiddleY / m_dblSeriesRangeY) * r.Height)
 
-            DrawPoint(dblX, lngNull - lngValheight, intSeries)
+              DrawPoint(dblX, lngNull - lngValheight, intSeries)
 
-            'Add the data point caption
-            If (m_blnShowValues Or m_blnHotSpots) Then
-              ' Point graph captions always sit 15 px above the point.
-              m_vcc.AddCaption(New ValueCaption(intSeries, intNumofX, dblX, lngNull - lngValheight - 15, CStr(en.Current), dblX, lngNull - lngValheight))
+              'Add the data point caption
+              If (m_blnShowValues Or m_blnHotSpots) Then
+                ' Point graph captions always sit 15 px above the point.
+                m_vcc.AddCaption(New ValueCaption(intSeries, intNumofX, dblX, lngNull - lngValheight - 15, CStr(en.Current), dblX, lngNull - lngValheight))
+              End If
             End If
 
             ' Update for the next x-axis data point
@@ -451,7 +459,7 @@ Partial Public Class CrossingCharts
 
             'Add the data point caption
             If (m_blnShowValues Or m_blnHotSpots) Then
-              If (lngValheight < 0) Then
+              If (lngCurValheight < 0) Then
                 m_vcc.AddCaption(New ValueCaption(intSeries, intCount, dblX, lngNull - lngCurValheight + 15, CStr(en.Current), dblX, lngNull - lngCurValheight))
               Else
                 m_vcc.AddCaption(New ValueCaption(intSeries, intCount, dblX, lngNull - lngCurValheight - 10, CStr(en.Current), dblX, lngNull - lngCurValheight))
@@ -469,7 +477,9 @@ Partial Public Class CrossingCharts
         MyGP.AddPath(New System.Drawing.Drawing2D.GraphicsPath(New PointF() {New PointF(dblX, lngNull)}, New Byte() {Drawing2D.PathPointType.Line}), True)
         ' LeftClr and RightClr hold what the color ramp call returned for the last item only, and
         ' the gradient runs from the top to the bottom of the rectangle, not along x.
-        _g.FillPath(New System.Drawing.Drawing2D.LinearGradientBrush(New System.Drawing.PointF(0, r.Top), New System.Drawing.PointF(0, r.Bottom), LeftClr, RightClr), MyGP)
+        Using brFill As New System.Drawing.Drawing2D.LinearGradientBrush(New System.Drawing.PointF(0, r.Top), New System.Drawing.PointF(0, r.Bottom), LeftClr, RightClr)
+          _g.FillPath(brFill, MyGP)
+        End Using
         _g.DrawPath(m_arrSeriesLineStyle(intSeries), MyGP)
       Next
 
