@@ -92,11 +92,12 @@ Partial Public Class CrossingCharts
                                 m_DrawRectShadow(rct, colorDark, colorLight)
                             End If
                         End If
+                    Catch ex As Exception
+                    Finally
                         ' Advanced for Nothing entries too, so each later value stays in its own X
                         ' category slot and lines up with the other series.
                         dblX = dblX + 1
                         dblXPosItem = dblXPosItem + dblWidth
-                    Catch ex As Exception
                     End Try
                 Next shad
             Next x
@@ -113,20 +114,24 @@ Partial Public Class CrossingCharts
                         lyItem = (shad - m_dblSeriesMinY) / m_dblSeriesRangeY * r.Height - m_dblSeriesMiddleY / m_dblSeriesRangeY * r.Height
                         If lyItem < 0 Then
                             rct = New Rectangle(dblXPosItem, lyZero, dblRectWidth, -lyItem)
-                            Dim brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
-                            ' A bell shape with focus 0.5 puts colorLight in the middle and
-                            ' colorDark at both edges, which gives the cylinder its rounded look.
-                            brush.SetSigmaBellShape(0.5)
-                            _g.FillRectangle(brush, rct)
+                            Using brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
+                                ' A bell shape with focus 0.5 puts colorLight in the middle and
+                                ' colorDark at both edges, which gives the cylinder its rounded look.
+                                brush.SetSigmaBellShape(0.5)
+                                _g.FillRectangle(brush, rct)
+                            End Using
                         Else
                             If lyItem = 0 Then lyItem = 1
                             rct = New Rectangle(dblXPosItem, lyZero - lyItem, dblRectWidth, lyItem)
-                            Dim brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
-                            brush.SetSigmaBellShape(0.5)
-                            _g.FillRectangle(brush, rct)
+                            Using brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
+                                brush.SetSigmaBellShape(0.5)
+                                _g.FillRectangle(brush, rct)
+                            End Using
                         End If
                         ' The outline is drawn after the fill so the fill does not cover it.
-                        _g.DrawRectangle(New Pen(Color.Black, 1), rct)
+                        Using outline As New Pen(Color.Black, 1)
+                            _g.DrawRectangle(outline, rct)
+                        End Using
                         ' One caption object serves both value labels and hot spots, so it is
                         ' built whenever either is on.
                         If (m_blnShowValues = True Or m_blnHotSpots = True) Then
@@ -145,9 +150,10 @@ Partial Public Class CrossingCharts
                             m_vcc.AddCaption(vltCell)
                         End If
                     End If
+                Catch ex As Exception
+                Finally
                     dblX = dblX + 1
                     dblXPosItem = dblXPosItem + dblWidth
-                Catch ex As Exception
                 End Try
             Next shad
         Next x
@@ -223,9 +229,10 @@ Partial Public Class CrossingCharts
                             m_vcc.AddCaption(vltCell)
                         End If
                     End If
+                Catch ex As Exception
+                Finally
                     dblX = dblX + 1
                     dblXPosItem = dblXPosItem + dblWidth
-                Catch ex As Exception
                 End Try
             Next shad
         Next x
@@ -293,9 +300,13 @@ Partial Public Class CrossingCharts
                                 pcore(1) = New PointF(pc(1).X + 5, pc(1).Y - 5)
                                 pcore(2) = New PointF(pc(2).X + 5, pc(2).Y - 5)
                                 rctc = New RectangleF(rct.Left + 5, rct.Top - 5, rct.Width, rct.Height)
-                                _g.FillPolygon(New LinearGradientBrush(rctc, clrShadowLight, clrShadowDark, LinearGradientMode.Vertical), pcore)
+                                Using shadowBrush As New LinearGradientBrush(rctc, clrShadowLight, clrShadowDark, LinearGradientMode.Vertical)
+                                    _g.FillPolygon(shadowBrush, pcore)
+                                End Using
                             End If
-                            _g.FillPolygon(New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Vertical), pc)
+                            Using fillBrush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Vertical)
+                                _g.FillPolygon(fillBrush, pc)
+                            End Using
                         Else
                             If lyItem = 0 Then lyItem = 1
                             rct = New Rectangle(dblXPosItem, lyZero - lyItem, dblRectWidth, lyItem)
@@ -309,12 +320,18 @@ Partial Public Class CrossingCharts
                                 pcore(1) = New PointF(pc(1).X + 5, pc(1).Y - 5)
                                 pcore(2) = New PointF(pc(2).X + 5, pc(2).Y - 5)
                                 rctc = New RectangleF(rct.Left + 5, rct.Top - 5, rct.Width, rct.Height)
-                                _g.FillPolygon(New LinearGradientBrush(rctc, clrShadowDark, clrShadowLight, LinearGradientMode.Vertical), pcore)
+                                Using shadowBrush As New LinearGradientBrush(rctc, clrShadowDark, clrShadowLight, LinearGradientMode.Vertical)
+                                    _g.FillPolygon(shadowBrush, pcore)
+                                End Using
                             End If
-                            _g.FillPolygon(New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Vertical), pc)
+                            Using fillBrush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Vertical)
+                                _g.FillPolygon(fillBrush, pc)
+                            End Using
                         End If
                         ' A 2-pixel outline drawn after the fill, for both orientations.
-                        _g.DrawPolygon(New Pen(Color.Black, 2), pc)
+                        Using outline As New Pen(Color.Black, 2)
+                            _g.DrawPolygon(outline, pc)
+                        End Using
                         If (m_blnShowValues = True Or m_blnHotSpots = True) Then
                             Dim vltCell As ValueCaption
                             If lyItem < 0 Then
@@ -328,9 +345,10 @@ Partial Public Class CrossingCharts
                             m_vcc.AddCaption(vltCell)
                         End If
                     End If
+                Catch ex As Exception
+                Finally
                     dblX = dblX + 1
                     dblXPosItem = dblXPosItem + dblWidth
-                Catch ex As Exception
                 End Try
             Next shad
         Next x
@@ -390,9 +408,10 @@ Partial Public Class CrossingCharts
                                 m_DrawRectShadow(rct, colorDark, colorLight)
                             End If
                         End If
+                    Catch ex As Exception
+                    Finally
                         dblX = dblX + 1
                         dblXPosItem = dblXPosItem + dblWidth
-                    Catch ex As Exception
                     End Try
                 Next shad
             Next x
@@ -409,17 +428,19 @@ Partial Public Class CrossingCharts
                         lyItem = (shad - m_dblSeriesMinY) / m_dblSeriesRangeY * r.Height - m_dblSeriesMiddleY / m_dblSeriesRangeY * r.Height
                         If lyItem < 0 Then
                             rct = New Rectangle(dblXPosItem, lyZero, dblRectWidth, -lyItem)
-                            Dim brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
-                            brush.SetSigmaBellShape(0.5)
-                            rr = New RoundedRectangle(_g, rct, 0.7)
-                            rr.Render(Color.Black, brush)
+                            Using brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
+                                brush.SetSigmaBellShape(0.5)
+                                rr = New RoundedRectangle(_g, rct, 0.7)
+                                rr.Render(Color.Black, brush)
+                            End Using
                         Else
                             If lyItem = 0 Then lyItem = 1
                             rct = New Rectangle(dblXPosItem, lyZero - lyItem, dblRectWidth, lyItem)
-                            Dim brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
-                            brush.SetSigmaBellShape(0.5)
-                            rr = New RoundedRectangle(_g, rct, 0.7)
-                            rr.Render(Color.Black, brush)
+                            Using brush As New LinearGradientBrush(rct, colorDark, colorLight, LinearGradientMode.Horizontal)
+                                brush.SetSigmaBellShape(0.5)
+                                rr = New RoundedRectangle(_g, rct, 0.7)
+                                rr.Render(Color.Black, brush)
+                            End Using
 
                         End If
 
@@ -436,9 +457,10 @@ Partial Public Class CrossingCharts
                             m_vcc.AddCaption(vltCell)
                         End If
                     End If
+                Catch ex As Exception
+                Finally
                     dblX = dblX + 1
                     dblXPosItem = dblXPosItem + dblWidth
-                Catch ex As Exception
                 End Try
             Next shad
         Next x
