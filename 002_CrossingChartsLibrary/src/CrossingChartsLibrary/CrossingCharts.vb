@@ -317,7 +317,11 @@ Partial Public Class CrossingCharts
                     theImageAttributes.SetColorMatrix(cm, System.Drawing.Imaging.ColorMatrixFlag.Default, System.Drawing.Imaging.ColorAdjustType.Bitmap)
 
                     'draw using modified image attributes
-                    _g.g.DrawImage(m_GridBackgroundImage, r, 0, 0, m_GridBackgroundImage.Width, m_GridBackgroundImage.Height, GraphicsUnit.Pixel, theImageAttributes)
+                    Try
+                        _g.g.DrawImage(m_GridBackgroundImage, r, 0, 0, m_GridBackgroundImage.Width, m_GridBackgroundImage.Height, GraphicsUnit.Pixel, theImageAttributes)
+                    Finally
+                        theImageAttributes.Dispose()
+                    End Try
                 Else
                     _g.g.DrawImage(m_GridBackgroundImage, r)
                 End If
