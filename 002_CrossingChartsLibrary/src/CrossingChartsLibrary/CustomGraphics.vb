@@ -62,7 +62,9 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Left + dx, r.Top, r.Right + dx, r.Bottom)
                 path.AddLine(r.Right + dx, r.Bottom, r.Right, r.Bottom)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
 
                 'right
@@ -72,7 +74,9 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Right + dx, r.Bottom, r.Right + dx, r.Bottom + dy)
                 path.AddLine(r.Right + dx, r.Bottom + dy, r.Right, r.Bottom + dy)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, topStartColor, bottomStartColor, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, topStartColor, bottomStartColor, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
 
                 path.Reset()
@@ -83,7 +87,9 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Right, r.Bottom, r.Right, r.Bottom + dy)
                 path.AddLine(r.Right, r.Bottom + dy, r.Left, r.Top + dy)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
             Else
                 ' CInt rounds each edge to a whole pixel, so fractional coordinates can shift by
@@ -96,7 +102,9 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Right, r.Top, r.Right, r.Top + dy)
                 path.AddLine(r.Right, r.Top + dy, r.Left, r.Bottom + dy)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
 
                 'right
@@ -106,7 +114,9 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Right, r.Top + dy, r.Right + dx, r.Top + dy)
                 path.AddLine(r.Right + dx, r.Top + dy, r.Left + dx, r.Bottom + dy)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, topStartColor, bottomStartColor, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, topStartColor, bottomStartColor, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
 
                 path.Reset()
@@ -117,9 +127,14 @@ Namespace CrossingChartsLibrary
                 path.AddLine(r.Right + dx, r.Top, r.Right + dx, r.Top + dy)
                 path.AddLine(r.Right + dx, r.Top + dy, r.Right, r.Top + dy)
                 path.CloseFigure()
-                g.FillPath(New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical), path)
+                Using b As New LinearGradientBrush(rColor, c1, c2, LinearGradientMode.Vertical)
+                    g.FillPath(b, path)
+                End Using
                 g.DrawPath(borderPen, path)
             End If
+
+            path.Dispose()
+            borderPen.Dispose()
 
         End Sub
 
@@ -158,7 +173,7 @@ Namespace CrossingChartsLibrary
                 'Dibujamos el rectángulo de forma inversa
                 rect = New Rectangle(CInt(r.Left + r.Width / 2 - dx / 2), CInt(i - dy / 2), CInt(dx), CInt(dy))
 
-                If (i = r.Bottom) Or (i = r.Top) Then
+                If (i = j) Or (i = CInt(r.Top)) Then
                     Dim g2 As New Drawing.Drawing2D.GraphicsPath
                     g2.AddEllipse(rect)
                     Dim brush2 As New PathGradientBrush(g2)
@@ -168,13 +183,21 @@ Namespace CrossingChartsLibrary
                     brush2.SurroundColors = New Color() {c1}
                     brush2.CenterColor = c2
                     g.FillEllipse(brush2, rect)
+                    brush2.Dispose()
+                    g2.Dispose()
                 Else
                     ' Middle rows are only outlined, with a horizontal dark-to-light ramp that
                     ' reads as side shading.
                     Dim b As New Drawing.Drawing2D.LinearGradientBrush(rect, c1, c2, LinearGradientMode.Horizontal)
-                    g.DrawEllipse(New Pen(b), rect)
+                    Dim p2 As New Pen(b)
+                    g.DrawEllipse(p2, rect)
+                    p2.Dispose()
+                    b.Dispose()
                 End If
             Next
+
+            path.Dispose()
+            borderPen.Dispose()
 
         End Sub
 
@@ -221,7 +244,9 @@ Namespace CrossingChartsLibrary
             path.AddLine(r.Right + dx, r.Top - dy, r.Right, r.Top)
             path.AddLine(r.Right, r.Top, r.Left, r.Top)
             path.CloseFigure()
-            g.FillPath(New LinearGradientBrush(path.GetBounds, c2, c1, LinearGradientMode.BackwardDiagonal), path)
+            Using topBrush As New LinearGradientBrush(path.GetBounds, c2, c1, LinearGradientMode.BackwardDiagonal)
+                g.FillPath(topBrush, path)
+            End Using
             g.DrawPath(borderPen, path)
             path.Reset()
 
@@ -235,17 +260,24 @@ Namespace CrossingChartsLibrary
 
             ' This ramp runs from the lightened colour on the left to the darkened one on the
             ' right.
-            g.FillPath(New LinearGradientBrush(rColor, bottomStartColor, topStartColor, _
-             LinearGradientMode.Horizontal), path)
+            Using sideBrush As New LinearGradientBrush(rColor, bottomStartColor, topStartColor, _
+             LinearGradientMode.Horizontal)
+                g.FillPath(sideBrush, path)
+            End Using
             g.DrawPath(borderPen, path)
 
             ' Create fill brush
             Dim rf As Rectangle = Rectangle.FromLTRB(CInt(r.Left), CInt(r.Top), CInt(r.Left + r.Width), CInt(r.Top + r.Height))
 
-            g.FillRectangle(New LinearGradientBrush(rColor, c1, c2, _
-                LinearGradientMode.Vertical), rf)
+            Using frontBrush As New LinearGradientBrush(rColor, c1, c2, _
+                LinearGradientMode.Vertical)
+                g.FillRectangle(frontBrush, rf)
+            End Using
 
             g.DrawRectangle(borderPen, rf)
+
+            path.Dispose()
+            borderPen.Dispose()
 
         End Sub
 
@@ -284,13 +316,13 @@ Namespace CrossingChartsLibrary
                 p.StartFigure()
                 ' The outline runs clockwise from the top-left arc, so each arc starts where the
                 ' previous straight edge ends.
-                p.AddArc(New RectangleF(lx, ly, d, d), 180, 90)
+                If d > 0 Then p.AddArc(New RectangleF(lx, ly, d, d), 180, 90)
                 p.AddLine(lx + d, ly, lx + rf.Width - d, ly)
-                p.AddArc(New RectangleF(lx + rf.Width - d, ly, d, d), -90, 90)
+                If d > 0 Then p.AddArc(New RectangleF(lx + rf.Width - d, ly, d, d), -90, 90)
                 p.AddLine(lx + rf.Width, ly + d, lx + rf.Width, ly + rf.Height - d)
-                p.AddArc(New RectangleF(lx + rf.Width - d, ly + rf.Height - d, d, d), 0, 90)
+                If d > 0 Then p.AddArc(New RectangleF(lx + rf.Width - d, ly + rf.Height - d, d, d), 0, 90)
                 p.AddLine(lx + rf.Width - d, ly + rf.Height, lx + d, ly + rf.Height)
-                p.AddArc(New RectangleF(lx, ly + rf.Height - d, d, d), 90, 90)
+                If d > 0 Then p.AddArc(New RectangleF(lx, ly + rf.Height - d, d, d), 90, 90)
                 p.CloseFigure()
 
             Catch e As ApplicationException
