@@ -291,7 +291,7 @@ Public Class DelaunayTriangulation
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
             '' CrossingCharts.DelaunayTriangulation.compareX.Compare
 
-            Return CInt(x.x < y.x)
+            Return CType(x, Point).x.CompareTo(CType(y, Point).x)
         End Function
     End Class
 
