@@ -162,12 +162,14 @@ Namespace CrossingChartsLibrary
                             Dim br As New SolidBrush(selColor)
                             _g.FillRectangle(br, rect)
                             _g.DrawRectangle(m_penBlack, rect)
+                            br.Dispose()
                         Case STYLEPOINT.STYLEPOINT_CIRCLE_FILLED
                             'Circulo:
                             Dim rect As New Rectangle(vc2.X_HotSpot - chart.PointSize / 2 - 1, vc2.Y_HotSpot - chart.PointSize / 2 - 1, chart.PointSize + 2, chart.PointSize + 2)
                             Dim br As New SolidBrush(selColor)
                             _g.FillEllipse(br, rect)
                             _g.DrawEllipse(m_penBlack, rect)
+                            br.Dispose()
                         Case STYLEPOINT.STYLEPOINT_TRIANGLE_FILLED
                             'Triangulo:
                             Dim tri() As PointF = {New PointF(vc2.X_HotSpot, vc2.Y_HotSpot - chart.PointSize / 2), _
@@ -176,11 +178,13 @@ Namespace CrossingChartsLibrary
                             Dim br As New SolidBrush(selColor)
                             _g.FillPolygon(br, tri)
                             _g.DrawPolygon(m_penBlack, tri)
+                            br.Dispose()
                         Case STYLEPOINT.STYLEPOINT_CIRCLE
                             'Circulo:
                             Dim rect As New Rectangle(vc2.X_HotSpot - chart.PointSize / 2 - 1, vc2.Y_HotSpot - chart.PointSize / 2 - 1, chart.PointSize + 2, chart.PointSize + 2)
                             Dim p As New Pen(selColor)
                             _g.DrawEllipse(p, rect)
+                            p.Dispose()
 
                         Case STYLEPOINT.STYLEPOINT_TRIANGLE
                             'Triangulo:
@@ -189,11 +193,13 @@ Namespace CrossingChartsLibrary
                                                    New PointF(vc2.X_HotSpot - chart.PointSize / 2, vc2.Y_HotSpot + chart.PointSize / 2)}
                             Dim p As New Pen(selColor)
                             _g.DrawPolygon(p, tri)
+                            p.Dispose()
                         Case STYLEPOINT.STYLEPOINT_SQUARE
                             'Cuadrado:
                             Dim rect As New Rectangle(vc2.X_HotSpot - chart.PointSize / 2 - 1, vc2.Y_HotSpot - chart.PointSize / 2 - 1, chart.PointSize + 2, chart.PointSize + 2)
                             Dim p As New Pen(selColor)
                             _g.DrawRectangle(p, rect)
+                            p.Dispose()
                     End Select
                 End If
             Next
@@ -381,6 +387,7 @@ Namespace CrossingChartsLibrary
                     m_colVC.Item(i).X = m_colVC.Item(i).X_BestSoFar
                     m_colVC.Item(i).Y = m_colVC.Item(i).Y_BestSoFar
                 Next i
+                fntCurrValueCaption.Dispose()
             End If '--> If chart.ValuesLocationStyle = _..SMART_PLACEMENT
 
             'RECORREMOS TODAS LAS ETIQUETAS .VALUES (Después del arte de magia):
@@ -522,10 +529,15 @@ Namespace CrossingChartsLibrary
                     ' right and down, beneath the foreground text.
                     If chart.ValuesStyle = STYLECAPTION.STYLECAPTION_SHADOWED Then
                         Dim RectangleShadow As RectangleF = New RectangleF(rectSingleCaption.Left + 1, rectSingleCaption.Top + 1, rectSingleCaption.Width, rectSingleCaption.Height)
-                        _g.DrawString(strValueCaption, fntCurrValueCaption, New SolidBrush(backc), RectangleShadow, m_sf)
+                        Using brShadow As New SolidBrush(backc)
+                            _g.DrawString(strValueCaption, fntCurrValueCaption, brShadow, RectangleShadow, m_sf)
+                        End Using
                     End If
 
-                    _g.DrawString(strValueCaption, fntCurrValueCaption, New SolidBrush(forec), rectSingleCaption, m_sf)
+                    Using brText As New SolidBrush(forec)
+                        _g.DrawString(strValueCaption, fntCurrValueCaption, brText, rectSingleCaption, m_sf)
+                    End Using
+                    fntCurrValueCaption.Dispose()
 
                     ' ResetTransform clears the whole transform, including any that was set on the
                     ' graphics before Render was called.
