@@ -386,8 +386,10 @@ Public Class CustomGraphics
             ' only on screen.
             _svg.DrawRectangleRounded(borderColor, backColor, p.GetBounds())
         End If
-        _g.FillPath(New SolidBrush(backColor), p)
-        _g.DrawPath(New Pen(borderColor), p)
+        Using backBrush As New SolidBrush(backColor), borderPen As New Pen(borderColor)
+            _g.FillPath(backBrush, p)
+            _g.DrawPath(borderPen, p)
+        End Using
     End Sub
 
     Public Sub FillRoundedRectangle(ByVal pen As Pen, ByVal brush As LinearGradientBrush, ByVal p As GraphicsPath)
@@ -412,7 +414,8 @@ Public Class CustomGraphics
         Dim strokeOffset As Integer = Convert.ToInt32((Math.Ceiling(drawPen.Width)))
         bounds = RectangleF.Inflate(bounds, -strokeOffset, -strokeOffset)
 
-        drawPen.EndCap = drawPen.StartCap = LineCap.Round
+        drawPen.StartCap = LineCap.Round
+        drawPen.EndCap = LineCap.Round
 
         Dim gp As New GraphicsPath()
         ' AddArc takes the ellipse's bounding box, so the corner radius is half of cornerRadius. A
@@ -423,8 +426,12 @@ Public Class CustomGraphics
         gp.AddArc(bounds.X, bounds.Y + bounds.Height - cornerRadius, cornerRadius, cornerRadius, 90, 90)
         gp.CloseAllFigures()
 
-        _g.FillPath(New SolidBrush(fillColor), gp)
+        Using fillBrush As New SolidBrush(fillColor)
+            _g.FillPath(fillBrush, gp)
+        End Using
         _g.DrawPath(drawPen, gp)
+        gp.Dispose()
+        drawPen.Dispose()
     End Sub
 
 
