@@ -43,16 +43,17 @@ Public Class MyInputBox
     ''' empty answer looks like a cancel. A ":" is always appended to the prompt.
     ''' </summary>
     Public Shared Function InputBox2(ByVal language As LANGUAGE, ByVal prompt As String, ByVal title As String, Optional ByVal defaultResponse As String = "") As String
-        Dim i As New MyInputBox(language)
-        i.Text = title
-        i.Message.Text = prompt & ":"
-        i.TextBox.Text = defaultResponse
+        Using i As New MyInputBox(language)
+            i.Text = title
+            i.Message.Text = prompt & ":"
+            i.TextBox.Text = defaultResponse
 
-        If i.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-            Return i.TextBox.Text
-        Else
-            Return ""
-        End If
+            If i.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                Return i.TextBox.Text
+            Else
+                Return ""
+            End If
+        End Using
     End Function
 
 
