@@ -300,12 +300,12 @@ Partial Public Class CrossingCharts
                                 _g.FillRectangle(brBar, stBar)
                             End Using
                         Else
-                            cm = cStart
+                            cm = cEnd
                             If intLenghtBar = 0 Then
                                 intLenghtBar = 1
                             End If
                             stBar = New Rectangle(CInt(intXMidPos), CInt(dblLocalYPos), CInt(intLenghtBar), CInt(intLenghtTickBar))
-                            Using brBar As New LinearGradientBrush(stBar, cStart, cEnd, LinearGradientMode.Horizontal)
+                            Using brBar As New LinearGradientBrush(stBar, cStart, cm, LinearGradientMode.Horizontal)
                                 _g.FillRectangle(brBar, stBar)
                             End Using
                         End If
