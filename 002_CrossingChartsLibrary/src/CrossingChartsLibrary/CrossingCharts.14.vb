@@ -47,7 +47,7 @@ Partial Public Class CrossingCharts
         m_intValuesMaxWidth()
 
         ' Calculate geometric YScale factor.
-        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
+        If m_lngNumX = 0 Then Exit Sub
         ' j is the last series index, so the depth is split into j + 1 layers.
         j = UBound(m_arrSeries)
 
@@ -199,7 +199,7 @@ Partial Public Class CrossingCharts
         Dim iPos As Long, iValuePos As Long
 
         ' With no X values nothing is drawn, not even the grid.
-        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
+        If m_lngNumX = 0 Then Exit Sub
         j = UBound(m_arrSeries)
 
         ' Calculate X points.
@@ -329,7 +329,7 @@ Partial Public Class CrossingCharts
 
         ' Each cylinder fills one slot, so the width is split by m_lngNumX and not by m_lngNumX -
         ' 1 as in the point charts.
-        If m_lngNumX = 0 Then sf.Dispose() : Exit Sub
+        If m_lngNumX = 0 Then Exit Sub
         j = UBound(m_arrSeries)
 
         ' Calculate width and X points.
