@@ -11,7 +11,7 @@ Public Class SVG
     ''' </summary>
     Private gradientBlends As ArrayList
     ''' <summary>
-    ''' Counter behind the ids of blur filters ("b") and bubble gradients ("f"). Callers read _iter
+    ''' Counter behind the ids of blur filters ("b") and bubble gradients ("r"). Callers read _iter
     ''' right after iterFilter to refer to the id just made.
     ''' </summary>
     Private _iter As Integer = 0
@@ -95,7 +95,7 @@ Public Class SVG
         Else
             radius = r.Width * 0.25
         End If
-        xml &= "<rect x=""" & r.Left & """ y=""" & r.Top & """ width=""" & r.Width & """ height=""" & r.Height & """ rx=""" & radius & """ ry=""" & radius & """ style=""fill:rgb(" & backColor.R & "," & backColor.G & "," & backColor.B & ");fill-opacity:" & FormatNumber(backColor.A / 255) & ";stroke-width:1;stroke:rgb(" & borderColor.R & "," & borderColor.G & "," & borderColor.B & ")""/>"
+        xml &= "<rect x=""" & FormatNumber(r.Left) & """ y=""" & FormatNumber(r.Top) & """ width=""" & FormatNumber(r.Width) & """ height=""" & FormatNumber(r.Height) & """ rx=""" & radius & """ ry=""" & radius & """ style=""fill:rgb(" & backColor.R & "," & backColor.G & "," & backColor.B & ");fill-opacity:" & FormatNumber(backColor.A / 255) & ";stroke-width:1;stroke:rgb(" & borderColor.R & "," & borderColor.G & "," & borderColor.B & ")""/>"
     End Sub
 
     Public Sub DrawRectangleRounded(ByVal pen As Pen, ByVal brush As Drawing2D.LinearGradientBrush, ByVal r As RectangleF)
@@ -119,7 +119,7 @@ Public Class SVG
 
     Public Sub DrawText(ByVal text As String, ByVal font As Font, ByVal c As Color, ByVal x As Integer, ByVal y As Integer, ByVal sf As StringFormat)
         ' A font-size without a unit is read as user units (pixels).
-        Dim text2 As String = "<text x=""" & x & """ y=""" & y & """ font-family=""" & font.Name() & """ font-size=""" & font.SizeInPoints & """"
+        Dim text2 As String = "<text x=""" & x & """ y=""" & y & """ font-family=""" & font.Name() & """ font-size=""" & FormatNumber(font.SizeInPoints) & """"
         If font.Bold Then text2 += " font-weight=""bold"""
         If font.Italic Then text2 += " font-style=""italic"""
         text2 &= " fill=""rgb(" & c.R & "," & c.G & "," & c.B & ")"""
@@ -160,7 +160,7 @@ Public Class SVG
     End Sub
 
     Public Sub DrawText(ByVal text As String, ByVal font As Font, ByVal c As Color, ByVal r As RectangleF, ByVal rotation As Integer)
-        Dim text2 As String = "<text x=""" & r.Left & """ y=""" & r.Top & """ font-family=""" & font.Name() & """ font-size=""" & font.SizeInPoints & "pt"""
+        Dim text2 As String = "<text x=""" & FormatNumber(r.Left) & """ y=""" & FormatNumber(r.Top) & """ font-family=""" & font.Name() & """ font-size=""" & FormatNumber(font.SizeInPoints) & "pt"""
         If font.Bold Then text2 += " font-weight=""bold"""
         If font.Italic Then text2 += " font-style=""italic"""
         ' The SVG rotate attribute turns each glyph on its own, not the whole line. The colour is
@@ -218,7 +218,7 @@ Public Class SVG
     Public Sub FillPolygon(ByVal c As Color, ByVal points() As PointF)
         xml &= "<polygon fill=""rgb(" & c.R & "," & c.G() & "," & c.B() & ")"" points = """
         For i As Integer = 0 To points.Length - 1
-            xml &= points(i).X & "," & points(i).Y & " "
+            xml &= CStr(points(i).X).Replace(",", ".") & "," & CStr(points(i).Y).Replace(",", ".") & " "
         Next
         xml &= """ />"
     End Sub
@@ -350,8 +350,8 @@ Public Class SVG
         Dim c2 As Color = bs.SurroundColors(0)
 
         ' r uses radiusX only, so the gradient is circular in user space even for an oval.
-        xml &= "<defs><radialGradient id=""f" & iterFilter() & """ gradientUnits=""userSpaceOnUse"" cx=""" & centerX & """ cy=""" & centerY & """ r=""" & radiusX & """ fx=""" & focusX & """ fy=""" & focusY & """><stop offset=""0%"" stop-color=""rgb(" & c1.R & "," & c1.G & "," & c1.B & ")"" /><stop offset=""100%"" stop-color=""rgb(" & c2.R & "," & c2.G & "," & c2.B & ")"" /></radialGradient></defs>"
-        xml &= "<ellipse fill=""url(#f" & _iter & ")"" cx=""" & centerX & """ cy=""" & centerY & """ rx=""" & radiusX & """ ry=""" & radiusY & """ />"
+        xml &= "<defs><radialGradient id=""r" & iterFilter() & """ gradientUnits=""userSpaceOnUse"" cx=""" & centerX & """ cy=""" & centerY & """ r=""" & radiusX & """ fx=""" & focusX & """ fy=""" & focusY & """><stop offset=""0%"" stop-color=""rgb(" & c1.R & "," & c1.G & "," & c1.B & ")"" /><stop offset=""100%"" stop-color=""rgb(" & c2.R & "," & c2.G & "," & c2.B & ")"" /></radialGradient></defs>"
+        xml &= "<ellipse fill=""url(#r" & _iter & ")"" cx=""" & centerX & """ cy=""" & centerY & """ rx=""" & radiusX & """ ry=""" & radiusY & """ />"
     End Sub
 
     Public Sub FillEllipse(ByVal c As Color, ByVal r As Rectangle)

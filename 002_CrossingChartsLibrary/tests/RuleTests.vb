@@ -51,7 +51,7 @@ Public Class RuleTests
         Dim widths = Function(sizes As Double())
                          Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BUBBLE)
                          chart.Series = {New ArrayList(sizes.Select(Function(z, i) New Double() {i, i, z}).ToArray())}
-                         Return Regex.Matches(chart.CreateSVG(False), "<ellipse fill=""url\(#f\d+\)"" cx=""\d+"" cy=""\d+"" rx=""(\d+)""").Cast(Of Match)().Select(Function(m) 2 * CInt(m.Groups(1).Value)).ToList()
+                         Return Regex.Matches(chart.CreateSVG(False), "<ellipse fill=""url\(#r\d+\)"" cx=""\d+"" cy=""\d+"" rx=""(\d+)""").Cast(Of Match)().Select(Function(m) 2 * CInt(m.Groups(1).Value)).ToList()
                      End Function
         Assert.InRange(widths({100, 105, 110}).Max(), 99, 100)
         Dim small = widths({4, 10, 20})

@@ -128,6 +128,10 @@ Namespace CrossingChartsLibrary
                     Catch ex As System.Exception
                     End Try
                 Next
+                ' A series shorter than the longest ends its ribbon at its last point.
+                For i = Math.Max(aCount, 1) To m_lngNumX - 1
+                    org_pt(i) = org_pt(i - 1)
+                Next
 
                 Dim gp As New GraphicsPath
                 ' Front edge, a link to the back edge, the back edge walked in reverse, then back
@@ -225,6 +229,10 @@ Namespace CrossingChartsLibrary
                     Catch ex As System.Exception
                     End Try
                 Next v
+                ' A series shorter than the longest ends its ribbon at its last point.
+                For i = Math.Max(aCount, 1) To m_lngNumX - 1
+                    org_pt(i) = org_pt(i - 1)
+                Next
 
                 ' Floor of this series' front face. Series 0 sits on r.Bottom, and each higher
                 ' index rises by one depth share. For example, with 3 series and a slant of 30,
@@ -337,7 +345,6 @@ Namespace CrossingChartsLibrary
                         lngY = (v - m_dblSeriesMinYAcum) / m_dblSeriesRangeYAcum * (r.Height - m_sngSlantY) - ((m_dblSeriesMiddleYAcum / m_dblSeriesRangeYAcum) * (r.Height - m_sngSlantY))
                         org_pt(aCount) = New Point(CInt(dblAddX), CInt(lngLastY - lngY))
 
-                        aCount += 1
                         If m_blnShowValues Or m_blnHotSpots Then
                             If lCount < lngY Then
                                 Call m_vcc.AddCaption(New ValueCaption( _
@@ -348,10 +355,15 @@ Namespace CrossingChartsLibrary
                             End If
                         End If
                         lCount = lngY
+                        aCount += 1
                         dblAddX = dblAddX + dblDeltaX
                     Catch ex As System.Exception
                     End Try
                 Next v
+                ' A series shorter than the longest ends its ribbon at its last point.
+                For i = Math.Max(aCount, 1) To m_lngNumX - 1
+                    org_pt(i) = org_pt(i - 1)
+                Next
 
                 Dim y As Integer = CInt(r.Bottom - lngSeries * m_sngSlantY / (lngNumSerie + 1))
 
@@ -533,9 +545,9 @@ Namespace CrossingChartsLibrary
                             End If    'SB4
 
                             xTo = Cos(sngStartAngle * PI / 180) * (rr.Width / 2)
-                            Dim xTo2 As Double = Cos((sngStartAngle + sngSweepAngle) * PI / 180) * (rr.Width / 2)
+                            Dim xTo2 As Double = Cos((sngStartAngle - sngSweepAngle) * PI / 180) * (rr.Width / 2)
                             ' Horizontal distance on the rim between the points at sngStartAngle
-                            ' and sngStartAngle + sngSweepAngle. It drives the fit test and the
+                            ' and sngStartAngle - sngSweepAngle. It drives the fit test and the
                             ' smart-placement offset.
                             xTo2 = Abs(Max(xTo2, xTo) - Min(xTo2, xTo))
                             Dim mTo As Double = Cos((sngStartAngle - (sngSweepAngle / 2)) * PI / 180)

@@ -415,13 +415,13 @@ Partial Public Class CrossingCharts
 
         If m_GridBackgroundImageTransparency > 0 Then
 
-          ' The matrix multiplies the image alpha by the setting / 100; 30 draws the grid image at
-          ' 30 % of its own alpha. Values of 0 or less draw it unchanged.
+          ' The matrix multiplies the image alpha by (100 - the setting) / 100; 30 draws the grid
+          ' image at 70 % of its own alpha. Values of 0 or less draw it unchanged.
           Dim colorMatrixElements As Single()() = { _
              New Single() {1, 0, 0, 0, 0}, _
              New Single() {0, 1, 0, 0, 0}, _
              New Single() {0, 0, 1, 0, 0}, _
-           New Single() {0, 0, 0, CSng(m_GridBackgroundImageTransparency / 100), 0}, _
+           New Single() {0, 0, 0, CSng((100 - m_GridBackgroundImageTransparency) / 100), 0}, _
              New Single() {0, 0, 0, 0, 1}}
 
           Dim colorMatrix As New ColorMatrix(colorMatrixElements)

@@ -759,10 +759,10 @@ Namespace CrossingChartsLibrary
             If m_arrSeries IsNot Nothing Then
                 If m_GridBackgroundImage IsNot Nothing Then
                     If m_GridBackgroundImageTransparency > 0 Then
-                        ' Alpha is multiplied by m_GridBackgroundImageTransparency / 100. Example:
-                        ' 30 draws the image at 30 percent opacity, while 0 takes the plain draw
-                        ' at full opacity.
-                        Dim imm()() As Single = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, CSng(m_GridBackgroundImageTransparency / 100), 0}, New Single() {0, 0, 0, 0, 1}}
+                        ' Alpha is multiplied by (100 - m_GridBackgroundImageTransparency) / 100.
+                        ' Example: 30 draws the image at 70 percent opacity, while 0 takes the
+                        ' plain draw at full opacity.
+                        Dim imm()() As Single = {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, CSng((100 - m_GridBackgroundImageTransparency) / 100), 0}, New Single() {0, 0, 0, 0, 1}}
                         Dim cm As New System.Drawing.Imaging.ColorMatrix(imm)
                         Dim ia As New System.Drawing.Imaging.ImageAttributes()
                         ia.SetColorMatrix(cm, System.Drawing.Imaging.ColorMatrixFlag.[Default], System.Drawing.Imaging.ColorAdjustType.Bitmap)

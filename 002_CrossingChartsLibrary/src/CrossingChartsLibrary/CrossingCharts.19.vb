@@ -27,7 +27,7 @@ Partial Public Class CrossingCharts
         Dim rectTemp As Rectangle
         Dim i As Integer
         Dim x As Integer
-
+        Dim intDTRowHeight As Integer
         Dim intDTHeight As Integer
         Dim intWidth As Integer, intHeight As Integer
         Dim previousXAxisScaleMaximumDateTime As DateTime
@@ -144,20 +144,20 @@ Partial Public Class CrossingCharts
                                 ' A Gantt table has one row per item plus one. For example, a 14
                                 ' px font with 3 items gives (14+5)*4 = 76, or 101 after the 25 px
                                 ' added below.
-                                x = CInt(_g.MeasureString(m_arrItemsLegend(0), Me.m_DataTableFont).Height)
-                                intDTHeight = (x + 5) * (m_arrItemsLegend.Length + 1)
+                                intDTRowHeight = CInt(_g.MeasureString(m_arrItemsLegend(0), Me.m_DataTableFont).Height)
+                                intDTHeight = (intDTRowHeight + 5) * (m_arrItemsLegend.Length + 1)
                             End If
                         Else
                             ' Row height comes from the first series legend entry, so
                             ' m_arrSeriesLegend must have an element 0 whenever a non-Gantt data
                             ' table is shown.
-                            x = CInt(_g.MeasureString(m_arrSeriesLegend(0), Me.m_DataTableFont).Height)
-                            intDTHeight = (x + 5) * m_intNumSeries()
+                            intDTRowHeight = CInt(_g.MeasureString(m_arrSeriesLegend(0), Me.m_DataTableFont).Height)
+                            intDTHeight = (intDTRowHeight + 5) * m_intNumSeries()
                             ' And binds tighter than Or here, so the test reads: pie, or (more
                             ' than one item legend entry and the items legend is on). In either
                             ' case the table gets one extra row.
                             If IsArray(m_arrItemsLegend) AndAlso (m_blnIsPie() Or UBound(m_arrItemsLegend) > 0 And Me.m_blnItemsLegend) Then
-                                intDTHeight = (x + 5) * (m_intNumSeries + 1)
+                                intDTHeight = (intDTRowHeight + 5) * (m_intNumSeries + 1)
                             End If
                         End If
                         ' Puts the Datatable on Bottom, keeping at least 30 pixels for the chart

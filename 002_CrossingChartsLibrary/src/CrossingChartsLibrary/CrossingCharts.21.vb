@@ -165,7 +165,7 @@ Namespace CrossingChartsLibrary
                 ' The legend row border spans the full table width, including the legend column.
                 rt = New Rectangle(x0, y1, w, y)
                 _g.DrawRectangle(m_penBlack, rt)
-                For intItem As Long = 0 To Math.Min(UBound(m_arrItemsLegend), intNumItemsInRowTitle - 1)
+                For intItem As Long = m_DataTableStartIndex_CurrentValue To Math.Min(UBound(m_arrItemsLegend), m_DataTableLastIndex_CurrentValue)
 
                     If m_blnIsPie Then
                         rt = New Rectangle(x + 5, y1 + 5, y - 10, y - 10)
@@ -370,7 +370,7 @@ Namespace CrossingChartsLibrary
             Dim dblWidthItem As Double
 
             ' Bar-like styles place each point at the centre of its slot, while points start 15 px
-            ' from the left edge with the same step.
+            ' from the left edge with the same step, and other styles spread them edge to edge.
             If m_lngStyle = STYLE2D3D.STYLE2D_BAR Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_PYRAMID Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_PICTURES Or _
@@ -381,6 +381,9 @@ Namespace CrossingChartsLibrary
             ElseIf m_lngStyle = STYLE2D3D.STYLE2D_POINT Then
                 dblWidthItem = CDbl(r.Width) / CDbl(m_lngNumX)
                 x = r.Left + 15
+            Else
+                dblWidthItem = CDbl(r.Width) / CDbl(m_lngNumX - 1)
+                x = r.Left
             End If
 
             ' -1 means no earlier point yet, so the first valid value only sets the start of the
@@ -471,7 +474,7 @@ Namespace CrossingChartsLibrary
                 End Try
             Next
 
-            _g.DrawCurve(m_CalculationLineStyle, ptsFreeHand)
+            If iCount > 0 Then _g.DrawCurve(m_CalculationLineStyle, ptsFreeHand)
 
         End Sub
 

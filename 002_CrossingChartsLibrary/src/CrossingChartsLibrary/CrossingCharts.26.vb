@@ -340,10 +340,6 @@ Partial Public Class CrossingCharts
                             If dblValue > m_GaugesMax(i) Then
                                 dblValue = m_GaugesMax(i)
                             End If
-                        Case SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO
-                            If dblValue > m_GaugesMax(i) Then
-                                dblValue = m_GaugesMax(i)
-                            End If
                     End Select
 
                     If dblValue > m_GaugesMax(i) Then m_GaugesMax(i) = dblValue

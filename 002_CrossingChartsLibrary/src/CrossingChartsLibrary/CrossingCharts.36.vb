@@ -407,7 +407,7 @@ Partial Public Class CrossingCharts
         Next
 
         CreateAnimatedGIF = Drawing.Image.FromStream(oStream)
-        bw.Close()
+        bw.Flush()
 
         Return CreateAnimatedGIF
     End Function

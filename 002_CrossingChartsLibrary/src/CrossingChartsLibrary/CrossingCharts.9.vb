@@ -485,7 +485,7 @@ Partial Public Class CrossingCharts
                    New Single() {1, 0, 0, 0, 0}, _
                    New Single() {0, 1, 0, 0, 0}, _
                    New Single() {0, 0, 1, 0, 0}, _
-                   New Single() {0, 0, 0, m_GridBackgroundImageTransparency / 100, 0}, _
+                   New Single() {0, 0, 0, (100 - m_GridBackgroundImageTransparency) / 100, 0}, _
                    New Single() {0, 0, 0, 0, 1}}
 
                 ' Create a ColorMatrix object 

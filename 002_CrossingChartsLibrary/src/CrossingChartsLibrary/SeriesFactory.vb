@@ -195,14 +195,14 @@ Namespace CrossingChartsLibrary
 
             If colors_set Then
                 Dim nSeries As Integer = arrColors.Length
-                ' Row width comes from series 0's color list. Every other series must hold at
-                ' least that many colors, and any extra ones are not copied.
+                ' Row width comes from series 0's color list. A series with fewer colors leaves
+                ' the rest empty, and any extra ones are not copied.
                 Dim nItems As Integer = arrColors(0).Count
                 Dim v(nSeries)() As Color
                 For iSerie As Integer = 0 To nSeries - 1
                     ReDim v(iSerie)(nItems)
                     For iItem As Integer = 0 To nItems - 1
-                        v(iSerie)(iItem) = arrColors(iSerie).Item(iItem)
+                        If iItem < arrColors(iSerie).Count Then v(iSerie)(iItem) = arrColors(iSerie).Item(iItem)
                     Next
                 Next
                 chart.ItemsColors = v
@@ -402,9 +402,8 @@ Namespace CrossingChartsLibrary
                             Me.NewSerie()
                             For xColumn As Integer = 0 To grid.Columns.Count - 1
                                 If grid.Columns(xColumn).Visible Then
-                                    ' Cell values go straight to AddValue without ConvToDouble, so
-                                    ' nullValue is not applied in this mode.
-                                    Me.AddValue(grid(xColumn, yRow).Value)
+                                    ' An empty cell takes nullValue, as in the XY mode.
+                                    Me.AddValue(ConvToDouble(grid(xColumn, yRow).Value))
                                 End If
                             Next
                         End If

@@ -110,7 +110,7 @@ Namespace CrossingChartsLibrary
             If lang = CODE_LANGUAGE.VBNET Then
               code &= newKW & " ArrayList()"
             Else
-              code &= newKW & " ArrayList[]"
+              code &= newKW & " ArrayList()"
             End If
           Next
         Else
@@ -131,7 +131,7 @@ Namespace CrossingChartsLibrary
             If lang = CODE_LANGUAGE.VBNET Then
               code &= "  ." & name & "(" & i - 1 & ") = " & newKW & " ArrayList()" & term & vbCrLf
             Else
-              code &= "chart." & name & "[" & i - 1 & "] = " & newKW & " ArrayList[]" & term & vbCrLf
+              code &= "chart." & name & "[" & i - 1 & "] = " & newKW & " ArrayList()" & term & vbCrLf
             End If
             If o Is Nothing Then
               m_SaveSetting("", Nothing, Nothing, name)
@@ -170,10 +170,10 @@ Namespace CrossingChartsLibrary
             code &= newKW & " Pen(Color.FromArgb(" & CType(obj, Pen).Color.ToArgb() & "), " & CType(obj, Pen).Width & ")"
           Case "Font"
             Dim v = DirectCast(obj, Font)
-            s &= " type=""" & type.Name & """ family=""" & v.FontFamily.ToString + """ size=""" & m_WriteNumber(v.Size) & """"
-            code &= newKW & " Font(""" & v.FontFamily.ToString + """, " & m_WriteNumber(v.Size) & ")"
+            s &= " type=""" & type.Name & """ family=""" & v.FontFamily.Name + """ size=""" & m_WriteNumber(v.Size) & """"
+            code &= newKW & " Font(""" & v.FontFamily.Name + """, " & m_WriteNumber(v.Size) & ")"
           Case "String"
-            s &= " type=""" & type.Name & """ value=""" & obj.ToString() & """"
+            s &= " type=""" & type.Name & """ value=""" & Security.SecurityElement.Escape(obj.ToString()) & """"
             code &= """" & obj.ToString() & """"
           Case "Integer", "Long", "Int32", "Int64"
             s &= " type=""" & type.Name & """ value=""" & obj.ToString() & """"
@@ -331,7 +331,7 @@ Namespace CrossingChartsLibrary
         Dim x = xr.GetAttribute("family")
         If x IsNot Nothing Then ff = x
         x = xr.GetAttribute("size")
-        If x IsNot Nothing Then fs = x
+        If x IsNot Nothing Then fs = Val(x)
         x = xr.GetAttribute("color")
         If x IsNot Nothing Then color = Color.FromArgb(x)
         x = xr.GetAttribute("width")
@@ -464,7 +464,7 @@ Namespace CrossingChartsLibrary
       ' The text is Base64 of gzip of the ASCII XML built by GetSettings. Settings equal to a new
       ' chart's defaults are never written, so the chart is reset first rather than relying on the
       ' XML to restore them.
-      Dim b As Byte() = Convert.FromBase64String(settings), asc As New Text.ASCIIEncoding()
+      Dim b As Byte() = Convert.FromBase64String(settings), asc As New Text.UTF8Encoding()
       _chart.Reset(discardData)
       m_Apply(asc.GetString(DecompressByte(b)), discardData)
     End Sub
@@ -568,8 +568,7 @@ Namespace CrossingChartsLibrary
 
       m_Collect(discardData)
 
-      Dim asc As New Text.ASCIIEncoding()
-      ' Characters outside ASCII are encoded as "?".
+      Dim asc As New Text.UTF8Encoding()
       Dim bytes As Byte() = asc.GetBytes(s)
       Return Convert.ToBase64String(CompressByte(bytes))
 
@@ -642,7 +641,7 @@ Namespace CrossingChartsLibrary
             Case STYLE2D3D.STYLE2D_XY_SPLINE_DEV
               s &= "sf.AddPoint(" & m_WriteNumber(_chart.Series(i - 1)(j - 1)(0)) & ", " _
                 & m_WriteNumber(_chart.Series(i - 1)(j - 1)(1)) & ", " _
-                & m_WriteNumber(_chart.Series(i - 1)(j - 1)(1)) & ")"
+                & m_WriteNumber(_chart.Series(i - 1)(j - 1)(2)) & ")"
             ' For other styles each point is a single number.
             Case Else
               s &= "sf.AddValue(" & m_WriteNumber(_chart.Series(i - 1)(j - 1)) & ")"
