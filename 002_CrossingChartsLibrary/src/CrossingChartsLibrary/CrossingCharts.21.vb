@@ -370,7 +370,7 @@ Namespace CrossingChartsLibrary
             Dim dblWidthItem As Double
 
             ' Bar-like styles place each point at the centre of its slot, while points start 15 px
-            ' from the left edge with the same step, and other styles spread them edge to edge.
+            ' from the left edge with the same step.
             If m_lngStyle = STYLE2D3D.STYLE2D_BAR Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_PYRAMID Or _
                 m_lngStyle = STYLE2D3D.STYLE2D_PICTURES Or _
@@ -381,9 +381,6 @@ Namespace CrossingChartsLibrary
             ElseIf m_lngStyle = STYLE2D3D.STYLE2D_POINT Then
                 dblWidthItem = CDbl(r.Width) / CDbl(m_lngNumX)
                 x = r.Left + 15
-            Else
-                dblWidthItem = CDbl(r.Width) / CDbl(m_lngNumX - 1)
-                x = r.Left
             End If
 
             ' -1 means no earlier point yet, so the first valid value only sets the start of the

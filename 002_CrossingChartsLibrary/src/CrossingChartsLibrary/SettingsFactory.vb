@@ -136,8 +136,9 @@ Namespace CrossingChartsLibrary
             If o Is Nothing Then
               m_SaveSetting("", Nothing, Nothing, name)
             Else
-              ' Passing name(i) makes the nested ArrayList emit ".name(i).Add(...)" lines.
-              m_SaveSetting("", o.[GetType](), obj(i - 1), name & "(" & i - 1 & ")")
+              ' Passing name(i), or name[i] in C#, makes the nested ArrayList emit
+              ' ".name(i).Add(...)" lines.
+              m_SaveSetting("", o.[GetType](), obj(i - 1), name & If(lang = CODE_LANGUAGE.VBNET, "(" & i - 1 & ")", "[" & i - 1 & "]"))
             End If
           Next
         End If
