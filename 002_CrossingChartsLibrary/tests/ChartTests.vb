@@ -170,6 +170,31 @@ Public Class ChartTests
         Dim plain = chart.CreateSVG(False)
         Assert.DoesNotContain(">North<", plain)
         Assert.DoesNotContain(">Quarterly sales<", plain)
+
+        ' A side legend beside the data table keeps the plot as wide as without the table.
+        chart.ShowLegend = True
+        chart.LegendAlignment = STYLEALIGNMENT.STYLEALIGNMENT_MIDDLE_RIGHT
+        Dim plotWidth = Function() Regex.Match(chart.CreateSVG(False), "<rect x=""\d+"" y=""\d+"" width=""(\d+)"" height=""\d+"" style=""fill:rgb\(").Groups(1).Value
+        Dim withoutTable = plotWidth()
+        chart.ShowDataTable = True
+        Assert.Equal(withoutTable, plotWidth())
+
+        ' Items 2 and 3 head the table's columns when it starts at the second item.
+        chart.ItemsLegend = {"Q1", "Q2", "Q3"}
+        chart.ShowItemsLegend = True
+        chart.DataTableStartIndex = 2
+        Dim table = chart.CreateSVG(False)
+        Assert.Equal(1, Regex.Matches(table, ">Q1<").Count)
+        Assert.Equal(2, Regex.Matches(table, ">Q3<").Count)
+
+        ' A transparency of 10 draws the grid image at 90 % of its strength.
+        chart.GridBackgroundImage = New Bitmap(10, 10)
+        Using g = Graphics.FromImage(chart.GridBackgroundImage)
+            g.Clear(Red)
+        End Using
+        chart.GridBackgroundImageTransparency = 10
+        chart.RefreshChart()
+        Assert.True(PixelsNear(chart.Image, Red) > 20000)
     End Sub
 
     <Fact>

@@ -9,13 +9,14 @@ Public Class DataTests
         factory.AddValue(5) : factory.ItemLegend("Feb") : factory.ItemColor(ChartTests.Blue) : factory.AddToolTip("five")
         factory.NewSerie()
         factory.AddValue(4) : factory.ItemColor(ChartTests.Red)
-        factory.AddValue(6) : factory.ItemColor(ChartTests.Red)
+        factory.AddValue(6)
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
         factory.ApplyTo(chart)
         Assert.Equal({3.0, 5.0}, chart.Series(0).Cast(Of Double)())
         Assert.Equal({4.0, 6.0}, chart.Series(1).Cast(Of Double)())
         Assert.Equal({"Jan", "Feb"}, chart.ItemsLegend.Take(2))
         Assert.Equal(ChartTests.Blue.ToArgb(), chart.ItemColorGet(0, 1).ToArgb())
+        Assert.True(chart.ItemColorGet(1, 1).IsEmpty)
         Assert.Equal("five", chart.HotSpotTooltips(0)(1))
 
         Dim curve As New SeriesFactory()
@@ -140,6 +141,11 @@ Public Class DataTests
         view.CurrentCell = view(2, 1)
         Assert.True(chart.SelectionContains(1, 2))
         Assert.Equal(1, chart.SelectionItems.Count)
+
+        ' An empty cell reads as 0.
+        view(2, 1).Value = DBNull.Value
+        chart.DataSourceReload()
+        Assert.Equal(0.0, chart.Series(1)(2))
     End Sub
 
     <Fact>

@@ -111,6 +111,7 @@ Public Class ExportTests
         chart.XAxisScaleMode = SCALEMODE.SCALEMODE_FIXED_DATETIME
         chart.XAxisScaleMinimumDateTime = #1/1/2024#
         chart.XAxisScaleMaximumDateTime = #3/1/2024#
+        chart.HotSpotTooltips = {New ArrayList From {"start", "end"}}
         chart.RefreshChart()
         Dim source = "using System; using System.Collections; using System.Collections.Generic; using System.Drawing; using CrossingChartsLibrary;" &
             "public static class Generated { public static void Apply(CrossingCharts chart) {" & chart.Settings().GetCode(CODE_LANGUAGE.CSHARP) & "} }"
@@ -139,6 +140,22 @@ Public Class ExportTests
         Dim other = ChartTests.NewChart(STYLE2D3D.STYLE2D_PIE)
         other.SettingsFromString = settings
         Assert.Equal("Exported", other.Title)
+
+        ' Titles keep their markup characters and accents, fonts their family and size, on a
+        ' system with a decimal comma too.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim titled = BarChart()
+            titled.Title = "Año & <Q1>"
+            titled.TitleFont = New Font(FontFamily.GenericSerif, 8.25F)
+            Dim restored = ChartTests.NewChart(STYLE2D3D.STYLE2D_BAR)
+            restored.SettingsFromString = titled.Settings().GetSettings()
+            Assert.Equal("Año & <Q1>", restored.Title)
+            Assert.Equal({FontFamily.GenericSerif.Name, "8.25"}, {restored.TitleFont.FontFamily.Name, restored.TitleFont.Size.ToString(Globalization.CultureInfo.InvariantCulture)})
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal(STYLE2D3D.STYLE2D_LINE, other.Style)
         Assert.Equal(80.0, other.YAxisScaleMaximum)
         Assert.Null(other.Series)
@@ -154,6 +171,9 @@ Public Class ExportTests
         chart.Reset(True)
         Assert.Equal(New CrossingCharts().Title, chart.Title)
         Assert.Equal(STYLE2D3D.STYLE2D_LINE, copy.Style)
+        chart.Style = STYLE2D3D.STYLE2D_XY_SPLINE_DEV
+        chart.Series = {New ArrayList From {New Double() {1, 2, 0.5}}}
+        Assert.Contains("sf.AddPoint(1, 2, 0.5);", chart.Settings().GetCode(CODE_LANGUAGE.CSHARP))
     End Sub
 
     <Fact>

@@ -70,6 +70,15 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub GaugeMinimumZeroScaleReachesTheLargestValue()
+        Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE2D_GAUGE)
+        chart.SeriesFromString = "10,50"
+        chart.GaugesScaleMode = {SCALEMODE.SCALEMODE_AUTOMATIC_MIN_ZERO}
+        ' Ten scale labels from 0 to 50.
+        Assert.Contains(">44.44<", chart.CreateSVG(False))
+    End Sub
+
+    <Fact>
     Public Sub EqualValuesStillGiveARange()
         Dim chart = ChartTests.NewChart(STYLE2D3D.STYLE3D_XYZ_SCATTER)
         chart.Series = {New ArrayList From {New Double() {4, 4, 4}, New Double() {4, 4, 4}}}
