@@ -69,6 +69,17 @@ Public Class ExportTests
         chart.Title = "Sales & costs <2024>"
         Dim svg = Xml.Linq.XDocument.Parse(chart.CreateSVG(False))
         Assert.Contains(svg.Descendants().Where(Function(e) e.Name.LocalName = "text"), Function(e) e.Value = "Sales & costs <2024>")
+
+        ' Sizes and places keep a decimal point on a system with a decimal comma.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            chart.TitleFont = New Font(FontFamily.GenericSansSerif, 12.5F)
+            chart.ShowValues = True
+            Assert.DoesNotMatch(" (x|y|width|height|font-size)=""[^""]*,", chart.CreateSVG(False))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     Private Shared ReadOnly SliceColours As Color() = {ChartTests.Red, ChartTests.Blue, Color.Lime, Color.Orange}
