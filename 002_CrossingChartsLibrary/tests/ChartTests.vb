@@ -94,6 +94,20 @@ Public Class ChartTests
     End Sub
 
     <Fact>
+    Public Sub ThreeDSplineRibbonsEndAtTheirLastValue()
+        Dim chart = NewChart(STYLE2D3D.STYLE3D_SPLINE)
+        chart.SeriesFromString = "10,10,10,10;10,10;90,90,90,90"
+        chart.SeriesColor = {Color.Gray, Blue, Color.Gray}
+        chart.ShowSolidColors = True
+        chart.ShowValues = False
+        chart.ShowLegend = False
+        chart.ShowDataTable = False
+        chart.RefreshChart()
+        ' The short series stops at item 2 and leaves the right half of the plot alone.
+        Assert.Equal(0, PixelsNear(chart.Image.Clone(New Rectangle(300, 0, 300, 400), chart.Image.PixelFormat), Blue))
+    End Sub
+
+    <Fact>
     Public Sub RadarScaleLabelsRunFromTheMinimumToTheMaximum()
         Dim chart = NewChart(STYLE2D3D.STYLE2D_RADAR)
         chart.SeriesFromString = "30,40,50"

@@ -129,6 +129,12 @@ Public Class FeatureTests
             chart.Calculation = calculationStyle
             chart.RefreshChart()
         Next
+
+        ' A single item gives no curve to draw, and the chart is drawn without it.
+        chart.Style = STYLE2D3D.STYLE2D_BAR
+        chart.SeriesFromString = "5;7"
+        chart.Calculation = CALCULATION.CALCULATION_AVERAGE_SPLINE
+        chart.RefreshChart()
     End Sub
 
     Private Shared Function ScatterChart() As CrossingCharts

@@ -29,6 +29,22 @@ Public Class InteractionTests
     End Sub
 
     <Fact>
+    Public Sub StackedSplineAreaHotSpotsCarryTheirOwnItem()
+        Dim chart As New TestChart(STYLE2D3D.STYLE3D_SPLINE_STACKED_AREA)
+        chart.HotSpotsEnabled = True
+        chart.SeriesFromString = "10,20,30"
+        chart.RefreshChart()
+        Dim items As New SortedSet(Of Integer)
+        AddHandler chart.ValueMouseOver, Sub(g, s, i) items.Add(i)
+        For x = 0 To chart.Width Step 4
+            For y = 0 To chart.Height Step 4
+                chart.MouseAt(New Point(x, y))
+            Next
+        Next
+        Assert.Equal({0, 1, 2}, items)
+    End Sub
+
+    <Fact>
     Public Sub ClickSelectsTheItemAndRaisesItsEvents()
         Dim chart = XyzChart()
         Dim events As New List(Of String)
